@@ -1,0 +1,305 @@
+Imports System.Runtime.InteropServices
+
+Module WinMM
+
+    ''' <summary>
+    ''' Shared by every routine. Each MCI call overwrites it, so only the last command's result is
+    ''' ever checked.
+    ''' </summary>
+    Private retVal As Integer
+
+    Private Const SE_PRIVILEGE_ENABLED = 2
+    Private Const TOKEN_QUERY = 8
+    Private Const TOKEN_ADJUST_PRIVILEGES = 32
+    Private Const SE_SHUTDOWN_NAME = "SeShutdownPrivilege"
+
+    ''' <summary>
+    ''' These flags can be combined with Or, e.g. EWX_SHUTDOWN Or EWX_FORCE = 5.
+    ''' </summary>
+    Public Const EWX_LOGOFF = 0
+    Public Const EWX_SHUTDOWN = 1
+    Public Const EWX_REBOOT = 2
+    Public Const EWX_FORCE = 4
+    Public Const EWX_POWEROFF = 8
+    Public Const EWX_FORCEIFHUNG = &H10
+
+    ''' <summary>
+    ''' Pack 1 lays this out as one TOKEN_PRIVILEGES entry: count at offset 0, the 8-byte privilege
+    ''' LUID at offset 4 and attributes at offset 12, 16 bytes in all. Default packing would pad
+    ''' Value to offset 8 and shift Attr.
+    ''' </summary>
+    <StructLayout(LayoutKind.Sequential, Pack:=1)> _
+        Friend Structure Luid
+        Public Count As Integer
+        Public Value As Long
+        Public Attr As Integer
+    End Structure
+
+    ''' <summary>
+    ''' A Nothing return buffer with length 0 tells MCI that no reply text is wanted.
+    ''' </summary>
+    <DllImport("winmm.dll", EntryPoint:="mciSendStringA")> _
+    Private Function mciSendString(ByVal lpstrCommand As String, _
+                                ByVal lpstrReturnString As System.Text.StringBuilder, _
+                                ByVal uReturnLength As Integer, _
+                                ByVal hwndCallback As IntPtr) As Integer
+    End Function
+
+    <DllImport("winmm.dll", EntryPoint:="mciGetErrorStringA")> _
+    Private Function mciGetErrorString(ByVal dwError As Integer, _
+                                        ByVal lpstrBuffer As System.Text.StringBuilder, _
+                                        ByVal uLength As Integer) As Integer
+    End Function
+
+    <DllImport("kernel32.dll", ExactSpelling:=True, _
+       EntryPoint:="GetCurrentProcess")> Public Function GetCurrentProcess() _
+       As IntPtr
+    End Function
+
+    <DllImport("advapi32.dll", SetLastError:=True, _
+        EntryPoint:="OpenProcessToken")> Public Function OpenProcessToken(ByVal h _
+       As IntPtr, ByVal acc As Integer, ByRef phtok As IntPtr) _
+       As Boolean
+    End Function
+
+    <DllImport("advapi32.dll", SetLastError:=True, _
+     EntryPoint:="LookupPrivilegeValue")> Friend Function LookupPrivilegeValue(ByVal host _
+      As String, ByVal name As String, _
+      ByRef pluid As Long) As Boolean
+    End Function
+
+    <DllImport("advapi32.dll", SetLastError:=True, ExactSpelling:=True, _
+     EntryPoint:="AdjustTokenPrivileges")> Friend Function _
+     AdjustTokenPrivileges(ByVal htok As IntPtr, _
+     ByVal disall As Boolean, ByRef newst As Luid, _
+     ByVal len As Integer, ByVal prev As IntPtr, ByVal relen As _
+     IntPtr) As Boolean
+    End Function
+
+    <DllImport("user32.dll", SetLastError:=True, ExactSpelling:=True, _
+        EntryPoint:="ExitWindowsEx")> Friend Function ExitWindowsEx(ByVal flg As Integer,
+        ByVal rea As Integer) As Boolean
+    End Function
+
+    Private Function GetMciError(ByVal ErrorCode As Integer) As String
+        Dim buffer As New System.Text.StringBuilder(255)
+        ' mciGetErrorString returns zero when it does not know the code, and then an empty string
+        ' is returned.
+        If mciGetErrorString(ErrorCode, buffer, buffer.Capacity) = 0 Then
+            Return String.Empty
+        Else
+            Return buffer.ToString
+        End If
+    End Function
+
+    Public Sub openMovie()
+        Try
+            ' (1) CLEAR POSSIBLE PREVIOUS MOVIE
+            retVal = mciSendString("CLOSE MOVIE", Nothing, Nothing, Nothing)
+            ' (2) OPEN NEW MOVIE
+            retVal = mciSendString("OPEN " & Convert.ToChar(34) & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).INPUT_FILE_AVS & Convert.ToChar(34) & " TYPE MPEGVIDEO ALIAS MOVIE", Nothing, Nothing, Nothing)
+            If retVal = 0 Then
+            Else
+                _Error = True
+            End If
+        Catch ex As Exception
+            _Error = True
+        End Try
+    End Sub
+
+    Public Sub openMovieInWindow(ByVal hWnd As Integer)
+        ' (1) CLEAR POSSIBLE PREVIOUS MOVIE
+        retVal = mciSendString("CLOSE MOVIE", Nothing, Nothing, Nothing)
+        ' (2) OPEN NEW MOVIE
+        retVal = mciSendString("OPEN " & Convert.ToChar(34) & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).INPUT_FILE_AVS & Convert.ToChar(34) & " TYPE MPEGVIDEO ALIAS MOVIE PARENT " & hWnd & " STYLE CHILD ", Nothing, Nothing, Nothing)
+        ' VERIFICA
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [openMovieInWindow]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+        If Not retVal = 0 Then _Error = True
+    End Sub
+
+    Public Sub playMovie()
+        retVal = mciSendString("PLAY MOVIE", Nothing, Nothing, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [playMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+        ' The menu items are switched even when PLAY returned an error.
+        Form1.PlayToolStripMenuItem.Enabled = False
+        Form1.PauseToolStripMenuItem.Enabled = True
+    End Sub
+
+    Public Sub stopMovie()
+        retVal = mciSendString("STOP MOVIE", Nothing, Nothing, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [stopMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Public Sub closeMovie()
+        ' CLOSE ALL closes every MCI device this process opened, not only the MOVIE alias.
+        retVal = mciSendString("CLOSE ALL", Nothing, Nothing, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [closeMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Public Sub pauseMovie()
+        retVal = mciSendString("PAUSE MOVIE", Nothing, Nothing, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [pauseMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Public Sub resumeMovie()
+        retVal = mciSendString("RESUME MOVIE", Nothing, Nothing, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [resumeMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Public Sub GetSizeLocateMovie()
+        Dim buffer As New System.Text.StringBuilder(255)
+        retVal = mciSendString("WHERE MOVIE DESTINATION", buffer, buffer.Capacity, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [GetSizeLocateMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+        Dim returnValue As String = buffer.ToString
+        ' The reply is "left top width height", so items 2 and 3 are the size; "0 0 640 480" gives
+        ' 640 by 480. If the query failed the buffer is empty, Split gives one item and indexing
+        ' item 2 throws.
+        Dim returnValueArray As String() = returnValue.Split(" "c)
+        MOVIE(c).SCREEN_WIDTH = Integer.Parse(returnValueArray(2))
+        MOVIE(c).SCREEN_HEIGHT = Integer.Parse(returnValueArray(3))
+    End Sub
+
+    Public Sub SetSizeLocateMovie(ByVal leftPos As Integer, _
+                                    ByVal top As Integer, _
+                                    ByVal Width As Integer, _
+                                    ByVal Height As Integer)
+        retVal = mciSendString("PUT MOVIE WINDOW AT " & leftPos & " " & top & " " & Width & " " & Height, Nothing, Nothing, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [SetSizeLocateMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Public Sub ForwardBySeconds(ByVal Seconds As Integer)
+        ' FROM is read in the device's current time format, so MS is set first. With position
+        ' 12000 and Seconds 5 this plays from 17000.
+        retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
+        retVal = mciSendString("PLAY MOVIE FROM " & GetPositionInMS() + (1000 * Seconds), Nothing, Nothing, Nothing)
+
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [ForwardBySeconds]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Public Sub BackwardsBySeconds(ByVal Seconds As Integer)
+        retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
+        ' Nothing here stops at zero: position 3000 and Seconds 5 sends FROM -2000.
+        retVal = mciSendString("PLAY MOVIE FROM " & GetPositionInMS() - (1000 * Seconds), Nothing, Nothing, Nothing)
+
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [BackwardsBySeconds]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Public Function GetPositionInMS() As Integer
+        Dim buffer As New System.Text.StringBuilder(255)
+        retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
+        retVal = mciSendString("STATUS MOVIE POSITION", buffer, buffer.Capacity, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [GetPositionInMS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+        ' When the status call fails the buffer stays empty, and after the message box
+        ' Integer.Parse throws a FormatException.
+        Return Integer.Parse(buffer.ToString)
+    End Function
+
+    Public Sub SetPositionInMS(ByVal MilliSeconds As Integer)
+        retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
+        retVal = mciSendString("SEEK MOVIE TO " & MilliSeconds.ToString, Nothing, Nothing, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [SetPositionInMS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Public Function GetPosistionInFrames() As Integer
+        Dim buffer As New System.Text.StringBuilder(255)
+        ' This leaves the device in FRAMES format. That is why every millisecond routine sets MS
+        ' again before it reads or sends a position.
+        retVal = mciSendString("SET MOVIE TIME FORMAT FRAMES", Nothing, Nothing, Nothing)
+        retVal = mciSendString("STATUS MOVIE POSITION", buffer, buffer.Capacity, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [GetPosistionInFrames]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+        Return Integer.Parse(buffer.ToString)
+    End Function
+
+    Public Sub durationInMS()
+        Dim buffer As New System.Text.StringBuilder(255)
+        retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
+        retVal = mciSendString("STATUS MOVIE LENGTH", buffer, buffer.Capacity, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [durationInMS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+        ' Stored in milliseconds; 90000 is a minute and a half.
+        MOVIE(c).LENGTH = Integer.Parse(buffer.ToString)
+
+    End Sub
+
+    Public Sub nominalFrameRate()
+        Dim buffer As New System.Text.StringBuilder(255)
+        ' WAIT makes the call return only after the device has answered.
+        retVal = mciSendString("STATUS MOVIE NOMINAL FRAME RATE WAIT", buffer, buffer.Capacity, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [nominalFrameRate]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+        MOVIE(c).FPS = Integer.Parse(buffer.ToString)
+    End Sub
+
+    Public Function MovieStatus() As String
+        Dim buffer As New System.Text.StringBuilder(255)
+        retVal = mciSendString("STATUS MOVIE MODE", buffer, buffer.Capacity, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [MovieStatus]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+        ' Any other mode, such as seeking or not ready, is reported as UNKNOWN.
+        Select Case buffer.ToString.ToUpper
+            Case "PLAYING"
+                Return "PLAYING"
+            Case "PAUSED"
+                Return "PAUSED"
+            Case "STOPPED"
+                Return "STOPPED"
+            Case Else
+                Return "UNKNOWN"
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' flg takes the EWX_ values combined with Or, for example EWX_REBOOT Or EWX_FORCE = 6. The
+    ''' reason code passed is always 0.
+    ''' </summary>
+    Public Sub DoExitWindows(ByVal flg As Integer)
+        Dim hdlProcessHandle As IntPtr
+        Dim hdlTokenHandle As IntPtr
+        Dim tmpLuid As New Luid
+        hdlProcessHandle = GetCurrentProcess()
+        hdlTokenHandle = IntPtr.Zero
+        OpenProcessToken(hdlProcessHandle, _
+         (TOKEN_ADJUST_PRIVILEGES Or TOKEN_QUERY), _
+         hdlTokenHandle)
+        ' The order matters: the token is opened with adjust and query rights, the LUID for
+        ' SeShutdownPrivilege is looked up into Value, and the privilege is enabled before
+        ' ExitWindowsEx. Shutdown and restart need that privilege enabled.
+        tmpLuid.Count = 1
+        tmpLuid.Value = 0
+        tmpLuid.Attr = SE_PRIVILEGE_ENABLED
+        LookupPrivilegeValue(Nothing, SE_SHUTDOWN_NAME, tmpLuid.Value)
+        AdjustTokenPrivileges(hdlTokenHandle, False, _
+         tmpLuid, 0, IntPtr.Zero, IntPtr.Zero)
+        ExitWindowsEx(flg, 0)
+    End Sub
+
+End Module

@@ -1,0 +1,16 @@
+''' <summary>
+''' Caller fills comboVIDEO and comboAUDIO, shows this dialog, then reads both selections.
+''' </summary>
+Public Class DialogDVB
+
+    Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Me.DialogResult = Windows.Forms.DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        Me.Close()
+    End Sub
+
+End Class
