@@ -13,7 +13,6 @@ Partial Public Class Form1
 #Region "EVENT DELEGATES"
 
     Private Delegate Sub azidCallBackText(ByVal [text] As String)
-    Private Delegate Sub indexCallBackText(ByVal [text] As String)
     Private Delegate Sub normCallBackText(ByVal [text] As String)
     Private Delegate Sub pass11CallBackText(ByVal [text] As String)
     Private Delegate Sub pass12CallBackText(ByVal [text] As String)

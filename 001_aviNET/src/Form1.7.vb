@@ -194,7 +194,7 @@ Partial Public Class Form1
 
     End Sub
 
-    Private Sub WRITE_SUBTITLES()
+    Friend Sub WRITE_SUBTITLES()
 
         Try
             If Not File.Exists(MOVIE(c).INPUT_FOLDER_TEMP & "subs.idx") = True Then Exit Sub

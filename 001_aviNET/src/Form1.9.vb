@@ -7,8 +7,6 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     'WORKER BACKGROUNDS FOR MPA AND PCM AUDIO
-    Private WithEvents MPAMP3 As System.ComponentModel.BackgroundWorker
-    Private WithEvents PCMMP3 As System.ComponentModel.BackgroundWorker
 
     'DISPLAY MOVIE INFO
     'ADDITIONAL METHOD FOR DISPLAYING MOVIE AND ENCODING INFORMATION

@@ -148,8 +148,6 @@ Partial Public Class Form1
 
 #Region "ToAllSystems"
     'AZ_DOLBY_DIGITAL
-    Friend WithEvents lame2CLI As Process
-    Friend WithEvents lame3CLI As Process
 
     ''' <summary>
     ''' Matches only a line ending in a point, one digit, "%" and "]", such as "[12.5%]"; "[12%]"

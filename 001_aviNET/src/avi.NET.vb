@@ -578,7 +578,6 @@ Partial Public Class Form1
 #Region " COMPONENTS "
 
     Private WithEvents PASS1_1 As System.ComponentModel.BackgroundWorker
-    Private WithEvents PASS1_2 As System.ComponentModel.BackgroundWorker
     Private WithEvents PASS2_2 As System.ComponentModel.BackgroundWorker
     Private WithEvents MUX As System.ComponentModel.BackgroundWorker
 

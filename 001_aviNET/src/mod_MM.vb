@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-Module WinMM
+Module mod_MM
 
     ''' <summary>
     ''' Shared by every routine. Each MCI call overwrites it, so only the last command's result is
@@ -92,41 +92,43 @@ Module WinMM
         End If
     End Function
 
-    Public Sub openMovie()
+    Public Function MOVIE_OPEN_INITIAL() As Boolean
         Try
             ' (1) CLEAR POSSIBLE PREVIOUS MOVIE
             retVal = mciSendString("CLOSE MOVIE", Nothing, Nothing, Nothing)
             ' (2) OPEN NEW MOVIE
             retVal = mciSendString("OPEN " & Convert.ToChar(34) & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).INPUT_FILE_AVS & Convert.ToChar(34) & " TYPE MPEGVIDEO ALIAS MOVIE", Nothing, Nothing, Nothing)
             If retVal = 0 Then
+                Return True
             Else
-                _Error = True
+                CRITICAL_ERROR = True
             End If
         Catch ex As Exception
-            _Error = True
+            CRITICAL_ERROR = True
         End Try
-    End Sub
+        Return False
+    End Function
 
-    Public Sub openMovieInWindow(ByVal hWnd As Integer)
+    Public Sub MOVIE_OPEN_IN_WINDOW(ByVal hWnd As Integer)
         ' (1) CLEAR POSSIBLE PREVIOUS MOVIE
         retVal = mciSendString("CLOSE MOVIE", Nothing, Nothing, Nothing)
         ' (2) OPEN NEW MOVIE
         retVal = mciSendString("OPEN " & Convert.ToChar(34) & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).INPUT_FILE_AVS & Convert.ToChar(34) & " TYPE MPEGVIDEO ALIAS MOVIE PARENT " & hWnd & " STYLE CHILD ", Nothing, Nothing, Nothing)
         ' VERIFICA
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [openMovieInWindow]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_OPEN_IN_WINDOW]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
-        If Not retVal = 0 Then _Error = True
+        If Not retVal = 0 Then CRITICAL_ERROR = True
     End Sub
 
-    Public Sub playMovie()
+    Public Sub MOVIE_PLAY()
         retVal = mciSendString("PLAY MOVIE", Nothing, Nothing, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [playMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_PLAY]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
         ' The menu items are switched even when PLAY returned an error.
-        Form1.PlayToolStripMenuItem.Enabled = False
-        Form1.PauseToolStripMenuItem.Enabled = True
+        Form1.MenuPreview_PLAY.Enabled = False
+        Form1.MenuPreview_PAUSE.Enabled = True
     End Sub
 
     Public Sub stopMovie()
@@ -136,18 +138,35 @@ Module WinMM
         End If
     End Sub
 
-    Public Sub closeMovie()
-        ' CLOSE ALL closes every MCI device this process opened, not only the MOVIE alias.
-        retVal = mciSendString("CLOSE ALL", Nothing, Nothing, Nothing)
+    Public Sub MOVIE_CLOSE()
+        retVal = mciSendString("CLOSE MOVIE", Nothing, Nothing, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [closeMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_CLOSE]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
 
-    Public Sub pauseMovie()
+    Public Sub MOVIE_CLOSE_ALL()
+        ' CLOSE ALL closes every MCI device this process opened, not only the MOVIE alias.
+        retVal = mciSendString("CLOSE ALL", Nothing, Nothing, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [MOVIE_CLOSE_ALL]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Volume runs from 0 (mute) to 1000 (full), the levels Form1's preview menu sends.
+    ''' </summary>
+    Public Sub MOVIE_SET_VOLUME(ByVal Volume As Integer)
+        retVal = mciSendString("SETAUDIO MOVIE VOLUME TO " & Volume.ToString, Nothing, Nothing, Nothing)
+        If retVal <> 0 Then
+            MessageBox.Show("Routine - [MOVIE_SET_VOLUME]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        End If
+    End Sub
+
+    Public Sub MOVIE_PAUSE()
         retVal = mciSendString("PAUSE MOVIE", Nothing, Nothing, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [pauseMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_PAUSE]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
 
@@ -158,11 +177,11 @@ Module WinMM
         End If
     End Sub
 
-    Public Sub GetSizeLocateMovie()
+    Public Sub MOVIE_GET_DIMENSIONS()
         Dim buffer As New System.Text.StringBuilder(255)
         retVal = mciSendString("WHERE MOVIE DESTINATION", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [GetSizeLocateMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_GET_DIMENSIONS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
         Dim returnValue As String = buffer.ToString
         ' The reply is "left top width height", so items 2 and 3 are the size; "0 0 640 480" gives
@@ -173,13 +192,13 @@ Module WinMM
         MOVIE(c).SCREEN_HEIGHT = Integer.Parse(returnValueArray(3))
     End Sub
 
-    Public Sub SetSizeLocateMovie(ByVal leftPos As Integer, _
+    Public Sub MOVIE_SIZE_LOCATION(ByVal leftPos As Integer, _
                                     ByVal top As Integer, _
                                     ByVal Width As Integer, _
                                     ByVal Height As Integer)
         retVal = mciSendString("PUT MOVIE WINDOW AT " & leftPos & " " & top & " " & Width & " " & Height, Nothing, Nothing, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [SetSizeLocateMovie]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_SIZE_LOCATION]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
 
@@ -187,7 +206,7 @@ Module WinMM
         ' FROM is read in the device's current time format, so MS is set first. With position
         ' 12000 and Seconds 5 this plays from 17000.
         retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
-        retVal = mciSendString("PLAY MOVIE FROM " & GetPositionInMS() + (1000 * Seconds), Nothing, Nothing, Nothing)
+        retVal = mciSendString("PLAY MOVIE FROM " & MOVIE_GET_POSITION_MS() + (1000 * Seconds), Nothing, Nothing, Nothing)
 
         If retVal <> 0 Then
             MessageBox.Show("Routine - [ForwardBySeconds]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -197,30 +216,30 @@ Module WinMM
     Public Sub BackwardsBySeconds(ByVal Seconds As Integer)
         retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
         ' Nothing here stops at zero: position 3000 and Seconds 5 sends FROM -2000.
-        retVal = mciSendString("PLAY MOVIE FROM " & GetPositionInMS() - (1000 * Seconds), Nothing, Nothing, Nothing)
+        retVal = mciSendString("PLAY MOVIE FROM " & MOVIE_GET_POSITION_MS() - (1000 * Seconds), Nothing, Nothing, Nothing)
 
         If retVal <> 0 Then
             MessageBox.Show("Routine - [BackwardsBySeconds]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
 
-    Public Function GetPositionInMS() As Integer
+    Public Function MOVIE_GET_POSITION_MS() As Integer
         Dim buffer As New System.Text.StringBuilder(255)
         retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
         retVal = mciSendString("STATUS MOVIE POSITION", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [GetPositionInMS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_GET_POSITION_MS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
         ' When the status call fails the buffer stays empty, and after the message box
         ' Integer.Parse throws a FormatException.
         Return Integer.Parse(buffer.ToString)
     End Function
 
-    Public Sub SetPositionInMS(ByVal MilliSeconds As Integer)
+    Public Sub MOVIE_SET_POSITION_MS(ByVal MilliSeconds As Integer)
         retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
         retVal = mciSendString("SEEK MOVIE TO " & MilliSeconds.ToString, Nothing, Nothing, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [SetPositionInMS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_SET_POSITION_MS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
     End Sub
 
@@ -236,33 +255,33 @@ Module WinMM
         Return Integer.Parse(buffer.ToString)
     End Function
 
-    Public Sub durationInMS()
+    Public Sub MOVIE_DURATION_MS()
         Dim buffer As New System.Text.StringBuilder(255)
         retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
         retVal = mciSendString("STATUS MOVIE LENGTH", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [durationInMS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_DURATION_MS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
         ' Stored in milliseconds; 90000 is a minute and a half.
         MOVIE(c).LENGTH = Integer.Parse(buffer.ToString)
 
     End Sub
 
-    Public Sub nominalFrameRate()
+    Public Sub MOVIE_FRAME_RATE()
         Dim buffer As New System.Text.StringBuilder(255)
         ' WAIT makes the call return only after the device has answered.
         retVal = mciSendString("STATUS MOVIE NOMINAL FRAME RATE WAIT", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [nominalFrameRate]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_FRAME_RATE]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
         MOVIE(c).FPS = Integer.Parse(buffer.ToString)
     End Sub
 
-    Public Function MovieStatus() As String
+    Public Function MOVIE_STATUS() As String
         Dim buffer As New System.Text.StringBuilder(255)
         retVal = mciSendString("STATUS MOVIE MODE", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
-            MessageBox.Show("Routine - [MovieStatus]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Routine - [MOVIE_STATUS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
         ' Any other mode, such as seeking or not ready, is reported as UNKNOWN.
         Select Case buffer.ToString.ToUpper

@@ -1,8 +1,8 @@
 Imports System.Threading, System.Windows.Forms
 
 
-Public Class widthDialog
-    Private Sub widthDialog_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
+Public Class dialog_WIDTH
+    Private Sub dialog_WIDTH_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
 
         Label1.Text = "Regenerating Script..."
         Refresh()
@@ -11,27 +11,27 @@ Public Class widthDialog
         Thread.Sleep(10)
         System.Windows.Forms.Application.DoEvents()
 
-        ' Read before closeMovie so that SetPositionInMS below can resume playback at the same
+        ' Read before MOVIE_CLOSE so that MOVIE_SET_POSITION_MS below can resume playback at the same
         ' spot.
-        Dim Pos As Int32 = GetPositionInMS()
+        Dim Pos As Int32 = MOVIE_GET_POSITION_MS()
 
-        closeMovie()
+        MOVIE_CLOSE()
 
         Label1.Text = "Calculating Aspect Ratio..."
 
         Refresh()
         Thread.Sleep(10)
         System.Windows.Forms.Application.DoEvents()
-        SynthInitial()
+        SYNTH_INITIAL()
 
 
-        openMovie()
-        If _Error Then Me.Close()
+        MOVIE_OPEN_INITIAL()
+        If CRITICAL_ERROR Then Me.Close()
 
 
-        GetSizeLocateMovie()
+        MOVIE_GET_DIMENSIONS()
 
-        closeMovie()
+        MOVIE_CLOSE()
 
 
         Form1.previewSCREEN.Width = MOVIE(c).SCREEN_WIDTH
@@ -48,13 +48,13 @@ Public Class widthDialog
         Refresh()
         Thread.Sleep(10)
         System.Windows.Forms.Application.DoEvents()
-        SynthPreview()
+        SYNTH_PREVIEW()
 
 
-        openMovieInWindow(Form1.previewSCREEN.Handle.ToInt32())
-        SetPositionInMS(Pos)
+        MOVIE_OPEN_IN_WINDOW(Form1.previewSCREEN.Handle.ToInt32())
+        MOVIE_SET_POSITION_MS(Pos)
         Pos = Nothing
-        playMovie()
+        MOVIE_PLAY()
 
         Me.Close()
 
