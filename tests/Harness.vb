@@ -1,0 +1,111 @@
+''' <summary>
+''' Runs every test on the UI thread and answers the modal dialogs they raise from a timer, as a
+''' user would; prints "N passed, N failed" last.
+''' </summary>
+Module Harness
+
+    Private ReadOnly Pending As New List(Of Func(Of Form, Boolean))
+    Private ReadOnly Unexpected As New List(Of String)
+    Private WithEvents Watch As New Timer With {.Interval = 100}
+
+    ''' <summary>
+    ''' The next modal dialog of type T gets act, which must close it. Answers are taken in order.
+    ''' </summary>
+    Sub Answer(Of T As Form)(ByVal act As Action(Of T))
+        Pending.Add(Function(f As Form)
+                        If Not TypeOf f Is T Then Return False
+                        act(DirectCast(f, T))
+                        Return True
+                    End Function)
+    End Sub
+
+    ''' <summary>
+    ''' A message box is answered by the text of one of its buttons.
+    ''' </summary>
+    Sub AnswerMessage(ByVal button As String, ByVal shown As List(Of String))
+        Pending.Add(Function(f As Form)
+                        If f.GetType.Name <> "MessageBoxForm" Then Return False
+                        shown.Add(f.Text)
+                        Press(f, button)
+                        Return True
+                    End Function)
+    End Sub
+
+    Sub Press(ByVal parent As Control, ByVal text As String)
+        For Each ctl As Control In parent.Controls
+            If TypeOf ctl Is Button AndAlso ctl.Text = text Then DirectCast(ctl, Button).PerformClick() : Return
+            Press(ctl, text)
+        Next
+    End Sub
+
+    Private Sub Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watch.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+            If Not f.Visible OrElse Not f.Modal Then Continue For
+            If Pending.Count > 0 AndAlso Pending(0)(f) Then
+                Pending.RemoveAt(0)
+            ElseIf f.Visible Then
+                ' Nothing waits for this dialog: note it and close it so the run goes on.
+                Unexpected.Add(f.GetType.Name & ": " & f.Text)
+                f.DialogResult = DialogResult.Cancel
+            End If
+            Return
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Lets the program run until done says so; fails after the timeout.
+    ''' </summary>
+    Sub Pump(ByVal done As Func(Of Boolean), Optional ByVal seconds As Integer = 30)
+        Dim until As Date = Date.Now.AddSeconds(seconds)
+        While Not done()
+            If Date.Now > until Then Throw New Exception("timed out waiting")
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
+
+    Sub Check(ByVal condition As Boolean, ByVal message As String)
+        If Not condition Then Throw New Exception(message)
+    End Sub
+
+    ''' <summary>
+    ''' The program's main window, shown the way My.Application shows it.
+    ''' </summary>
+    Function OpenForm1() As avi.NET.Form1
+        Dim f As avi.NET.Form1 = avi.NET.My.MyProject.Forms.Form1
+        f.Show()
+        Pump(Function() f.Visible)
+        Return f
+    End Function
+
+    Sub CloseForm1()
+        avi.NET.My.MyProject.Forms.Form1.Close()
+        Application.DoEvents()
+    End Sub
+
+    <STAThread()>
+    Sub Main()
+        Dim tests As New List(Of KeyValuePair(Of String, Action))
+        tests.AddRange(StartTests.All)
+        tests.AddRange(MainRulesTests.All)
+        tests.AddRange(LibraryTests.All)
+        Watch.Start()
+        Dim passed, failed As Integer
+        For Each t In tests
+            Pending.Clear() : Unexpected.Clear()
+            Try
+                t.Value.Invoke()
+                Check(Pending.Count = 0, "an expected dialog never appeared")
+                Check(Unexpected.Count = 0, "unexpected dialog " & String.Join(", ", Unexpected))
+                passed += 1
+                Console.WriteLine("PASS " & t.Key)
+            Catch ex As Exception
+                failed += 1
+                Console.WriteLine("FAIL " & t.Key & ": " & ex.ToString)
+            End Try
+        Next
+        Console.WriteLine(passed & " passed, " & failed & " failed")
+        Environment.Exit(If(failed = 0, 0, 1))
+    End Sub
+
+End Module
