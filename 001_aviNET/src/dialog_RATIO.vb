@@ -1,17 +1,12 @@
-Imports System.Threading
-
+''' <summary>
+''' The preview menu's text names the ratio to force. The text is swapped afterwards, so the next
+''' click forces the source back. The preview is then rebuilt at the new ratio the same way a width
+''' change rebuilds it, by the Shown handler of dialog_WIDTH.
+''' </summary>
 Public Class dialog_RATIO
+    Inherits dialog_WIDTH
 
-    ''' <summary>
-    ''' The preview menu's text names the ratio to force. The text is swapped afterwards, so the
-    ''' next click forces the source back.
-    ''' </summary>
-    Private Sub dialog_RATIO_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Shown
-
-        Label1.Text = "Forcing Aspect Ratio..."
-        Refresh()
-        Thread.Sleep(10)
-        Application.DoEvents()
+    Protected Overrides Sub OnShown(ByVal e As EventArgs)
 
         If Form1.MenuPreview_RATIO.Text = "Force 16:9 input to 4:3" Then
             MOVIE(c).INDEX_ASPECTRATIO = "4:3"
@@ -22,10 +17,7 @@ Public Class dialog_RATIO
         End If
         Form1.ASPECT_SEED_CALCULATE()
 
-        ' The preview is rebuilt at the new ratio the same way a width change rebuilds it.
-        dialog_WIDTH.ShowDialog()
-
-        Me.Close()
+        MyBase.OnShown(e)
 
     End Sub
 
