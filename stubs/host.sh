@@ -46,4 +46,14 @@ host_layout() {
     # AviSynth and VobSub are found by their DLLs in the (empty) system folder.
     touch /avisynth.dll /vobsub.dll
     cp -f "$PROGRAM_DIR/libwinmm.so" "$dir/" 2>/dev/null || true
+    # The tools, under the relative Windows names the program starts them by.
+    host_tool "$dir" DGIndex DGIndex.exe "$STUBS/DGIndex/DGIndex.exe"
+}
+
+# Mono looks a tool such as Files\lame.exe up under its literal name in the current folder, then
+# starts it as Files/lame.exe under the working folder: both names lead to the stand-in.
+host_tool() {
+    mkdir -p "$1/$2"
+    ln -sf "$4" "$1/$2/$3"
+    ln -sf "$4" "$1/$2\\$3"
 }

@@ -31,6 +31,27 @@ Module Harness
                     End Function)
     End Sub
 
+    ''' <summary>
+    ''' The next file dialog gets the path typed into its name box and is accepted.
+    ''' </summary>
+    Sub AnswerFile(ByVal path As String)
+        Pending.Add(Function(f As Form)
+                        If f.GetType.Name <> "DialogForm" Then Return False
+                        FindAll(Of ComboBox)(f).First(Function(x) x.Visible And x.DropDownStyle = ComboBoxStyle.DropDown).Text = path
+                        FindAll(Of Button)(f).First(Function(x) x.Text.Replace("&", "") = "Open" Or x.Text.Replace("&", "") = "Save").PerformClick()
+                        Return True
+                    End Function)
+    End Sub
+
+    Function FindAll(Of T As Control)(ByVal parent As Control) As List(Of T)
+        Dim found As New List(Of T)
+        For Each ctl As Control In parent.Controls
+            If TypeOf ctl Is T Then found.Add(DirectCast(ctl, T))
+            found.AddRange(FindAll(Of T)(ctl))
+        Next
+        Return found
+    End Function
+
     Sub Press(ByVal parent As Control, ByVal text As String)
         For Each ctl As Control In parent.Controls
             If TypeOf ctl Is Button AndAlso ctl.Text = text Then DirectCast(ctl, Button).PerformClick() : Return
@@ -89,6 +110,7 @@ Module Harness
         tests.AddRange(StartTests.All)
         tests.AddRange(MainRulesTests.All)
         tests.AddRange(LibraryTests.All)
+        tests.AddRange(LoadTests.All)
         Watch.Start()
         Dim passed, failed As Integer
         For Each t In tests
