@@ -52,6 +52,46 @@ Module Harness
         Return found
     End Function
 
+    ''' <summary>
+    ''' Raises a control's protected event method, as the mouse or keyboard would.
+    ''' </summary>
+    Sub Raise(ByVal target As Object, ByVal method As String, ByVal e As EventArgs)
+        target.GetType.GetMethod(method, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(target, {e})
+    End Sub
+
+    Function Click() As MouseEventArgs
+        Return New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)
+    End Function
+
+    <Runtime.InteropServices.DllImport("winmm.dll", EntryPoint:="mciSendStringA")>
+    Private Function mciSendString(ByVal command As String, ByVal answer As Text.StringBuilder, ByVal length As Integer, ByVal callback As IntPtr) As Integer
+    End Function
+
+    ''' <summary>
+    ''' Asks the MCI stand-in the program talks to.
+    ''' </summary>
+    Function Mci(ByVal command As String) As String
+        Dim answer As New Text.StringBuilder(255)
+        mciSendString(command, answer, answer.Capacity, IntPtr.Zero)
+        Return answer.ToString
+    End Function
+
+    ''' <summary>
+    ''' Picks the file in IN's dialog and waits until the preview is loaded.
+    ''' </summary>
+    Sub LoadMovie(ByVal f As avi.NET.Form1, ByVal file As String)
+        ' IN is on the first tab, which a loaded movie leaves for the options tab.
+        f.TabControl1.SelectedIndex = 0
+        AnswerFile(file)
+        avi.NET.MovieLoaded = False
+        f.bIN.PerformClick()
+        Pump(Function() avi.NET.MovieLoaded, 60)
+    End Sub
+
+    Function Script() As String
+        Return File.ReadAllText((avi.NET.MOVIE(avi.NET.c).INPUT_FOLDER_TEMP & avi.NET.MOVIE(avi.NET.c).INPUT_FILE_AVS).Replace("\", "/"))
+    End Function
+
     Sub Press(ByVal parent As Control, ByVal text As String)
         For Each ctl As Control In parent.Controls
             If TypeOf ctl Is Button AndAlso ctl.Text = text Then DirectCast(ctl, Button).PerformClick() : Return
@@ -61,7 +101,8 @@ Module Harness
 
     Private Sub Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watch.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-            If Not f.Visible OrElse Not f.Modal Then Continue For
+            ' Progress dialogs have no button to press and close themselves.
+            If Not f.Visible OrElse Not f.Modal OrElse FindAll(Of Button)(f).Count = 0 Then Continue For
             If Pending.Count > 0 AndAlso Pending(0)(f) Then
                 Pending.RemoveAt(0)
             ElseIf f.Visible Then
@@ -99,9 +140,15 @@ Module Harness
         Return f
     End Function
 
+    ''' <summary>
+    ''' Closing the main window ends the program; the next test starts it afresh, so the globals
+    ''' a new process would begin with are set back too.
+    ''' </summary>
     Sub CloseForm1()
         avi.NET.My.MyProject.Forms.Form1.Close()
         Application.DoEvents()
+        avi.NET.MovieLoaded = False
+        avi.NET.c = 0
     End Sub
 
     <STAThread()>
@@ -113,7 +160,10 @@ Module Harness
         tests.AddRange(LoadTests.All)
         Watch.Start()
         Dim passed, failed As Integer
-        For Each t In tests
+        ' TESTS=word runs only the tests whose names hold it.
+        Dim only As String = Environment.GetEnvironmentVariable("TESTS")
+        If Not String.IsNullOrEmpty(only) Then avi.NET.My.MySettings.Default.WARNING_X64 = True
+        For Each t In tests.Where(Function(x) String.IsNullOrEmpty(only) OrElse x.Key.Contains(only))
             Pending.Clear() : Unexpected.Clear()
             Try
                 t.Value.Invoke()
@@ -124,6 +174,7 @@ Module Harness
             Catch ex As Exception
                 failed += 1
                 Console.WriteLine("FAIL " & t.Key & ": " & ex.ToString)
+                CloseForm1()
             End Try
         Next
         Console.WriteLine(passed & " passed, " & failed & " failed")

@@ -3,7 +3,7 @@ Imports avi.NET
 Module MainRulesTests
 
     Function All() As KeyValuePair(Of String, Action)()
-        Return {New KeyValuePair(Of String, Action)("program: IN refuses a 33rd job", AddressOf InRefusesThirtyThirdJob),
+        Return {New KeyValuePair(Of String, Action)("program: IN refuses a 33rd job; a network path is refused", AddressOf InRefusesThirtyThirdJob),
                 New KeyValuePair(Of String, Action)("program: START stops on a missing source", AddressOf StartStopsOnMissingSource),
                 New KeyValuePair(Of String, Action)("program: ADD refuses an output that exists or is queued", AddressOf AddRefusesTakenOutput)}
     End Function
@@ -26,6 +26,11 @@ Module MainRulesTests
         Check(shown(0).Contains("too many"), shown(0))
         Check(c = MAXIMUM_INPUT_FILES And f.textMPG.Text = "", "nothing was loaded")
         c = 0
+
+        ' Only a fixed local drive is accepted: here every file under /, not a network share.
+        Answer(InfoAnswer(shown))
+        Check(Not mod_MAIN.SOURCE_HDD("\\server\share\movie.vob") And shown(1).Contains("NETWORK"), "network path refused")
+        Check(mod_MAIN.SOURCE_HDD(Path.GetTempFileName), "a local file is accepted")
         CloseForm1()
     End Sub
 

@@ -296,6 +296,8 @@ Partial Public Class Form1
         previewSCREEN.Visible = False
 
         dialog_WIDTH.ShowDialog()
+        ' Mono raises Shown only once for a form, so each showing gets a new default instance.
+        dialog_WIDTH.Dispose()
         TMdisplay.Enabled = True
         previewSCREEN.Visible = True
 
@@ -529,6 +531,8 @@ Partial Public Class Form1
         ' The width dialog opens again after an autocrop change, the same way it does after a
         ' width change.
         dialog_WIDTH.ShowDialog()
+        ' Mono raises Shown only once for a form, so each showing gets a new default instance.
+        dialog_WIDTH.Dispose()
         TMdisplay.Enabled = True
         previewSCREEN.Visible = True
 

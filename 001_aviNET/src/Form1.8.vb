@@ -432,6 +432,8 @@ Partial Public Class Form1
         previewSCREEN.Visible = False
 
         dialog_RATIO.ShowDialog()
+        ' Mono raises Shown only once for a form, so each showing gets a new default instance.
+        dialog_RATIO.Dispose()
 
         TMdisplay.Enabled = True
         previewSCREEN.Visible = True

@@ -461,6 +461,8 @@ Partial Public Class Form1
 
         ' display settings dialog
         dialog_UPDATE.ShowDialog()
+        ' Mono raises Shown only once for a form, so each showing gets a new default instance.
+        dialog_UPDATE.Dispose()
 
         ' load preview movie at current-location
         MOVIE_SET_POSITION_MS(CurrentPosition)
