@@ -42,12 +42,13 @@ host_layout() {
             '~mhz' "$(awk -F': ' '/^cpu MHz/{printf "%d", $2; exit}' /proc/cpuinfo)"
     # The codecs' own settings keys, which their installers create and mod_CODEC writes into.
     [ -d "$user/software/gnu/xvid" ] || host_key "$user" 'Software\GNU\XviD'
-    [ -d "$user/software/divxnetworks/divx4windows/state" ] || host_key "$user" 'Software\DivXNetworks\DivX4Windows\State'
+    [ -d "$user/software/divxnetworks/divx4windows/state" ] || host_key "$user" 'Software\DivXNetworks\DivX4Windows\State' '' settings
     # AviSynth and VobSub are found by their DLLs in the (empty) system folder.
     touch /avisynth.dll /vobsub.dll
     cp -f "$PROGRAM_DIR/libwinmm.so" "$dir/" 2>/dev/null || true
     # The tools, under the relative Windows names the program starts them by.
     host_tool "$dir" DGIndex DGIndex.exe "$STUBS/DGIndex/DGIndex.exe"
+    for tool in "$STUBS"/Files/*.exe; do host_tool "$dir" Files "$(basename "$tool")" "$tool"; done
 }
 
 # Mono looks a tool such as Files\lame.exe up under its literal name in the current folder, then

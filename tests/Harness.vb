@@ -158,6 +158,7 @@ Module Harness
         tests.AddRange(MainRulesTests.All)
         tests.AddRange(LibraryTests.All)
         tests.AddRange(LoadTests.All)
+        tests.AddRange(ConvertTests.All)
         Watch.Start()
         Dim passed, failed As Integer
         ' TESTS=word runs only the tests whose names hold it.
