@@ -30,7 +30,8 @@ host_layout() {
     local dir=$1
     export MONO_IOMAP=all
     export MONO_REGISTRY_PATH=$HOST/registry
-    export PATH=$STUBS/bin:$PATH
+    export AVINET_HOST=$HOST
+    export PATH=$HOST/shell:$STUBS/bin:$PATH
     export PROCESSOR_IDENTIFIER=${PROCESSOR_IDENTIFIER:-"$(uname -m) Family $(awk -F': ' '/^cpu family/{print $2; exit}' /proc/cpuinfo) Model $(awk -F': ' '/^model\t/{print $2; exit}' /proc/cpuinfo)"}
     local user=${HOME:-/root}/.mono/registry/CurrentUser
     # The machine: codecs registered as Video for Windows drivers, the processor as Windows lists it.
@@ -49,6 +50,14 @@ host_layout() {
     # The tools, under the relative Windows names the program starts them by.
     host_tool "$dir" DGIndex DGIndex.exe "$STUBS/DGIndex/DGIndex.exe"
     for tool in "$STUBS"/Files/*.exe; do host_tool "$dir" Files "$(basename "$tool")" "$tool"; done
+    # Mono here never reaches xdg-open for an address (its shell-execute gives up after looking
+    # the address up as a program), so each address the About dialog opens is such a program.
+    local address
+    for address in 'http://www.vendor.example' 'mailto:contact@vendor.example' \
+        'https://www.paypal.com/xclick/business=contact%40vendor.example&no_note=1&tax=0&currency_code=GBP'; do
+        mkdir -p "$(dirname "$HOST/shell/$address")"
+        ln -sf "$STUBS/browser" "$HOST/shell/$address"
+    done
 }
 
 # Mono looks a tool such as Files\lame.exe up under its literal name in the current folder, then

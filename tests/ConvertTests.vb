@@ -11,10 +11,11 @@ Module ConvertTests
     End Function
 
     ''' <summary>
-    ''' Loads a movie, lets set choose its settings and adds it to the job list.
+    ''' Loads a movie (unless one is loaded: file Nothing), lets choose set its settings and adds
+    ''' it to the job list.
     ''' </summary>
     Sub AddJob(ByVal f As Form1, ByVal file As String, ByVal choose As Action)
-        LoadMovie(f, file)
+        If file IsNot Nothing Then LoadMovie(f, file)
         choose()
         ' The QF that ADD checks is worked out by the display timer.
         Pump(Function() f.lQF.Text = MOVIE(c).QUALITY_FACTOR And (MOVIE(c).CONVERSION_MODE <> "QUANT" Or f.lQF.Text = "N/A"))

@@ -6,6 +6,7 @@ Module Harness
 
     Private ReadOnly Pending As New List(Of Func(Of Form, Boolean))
     Private ReadOnly Unexpected As New List(Of String)
+    Private ReadOnly Answered As New HashSet(Of Form)
     Private WithEvents Watch As New Timer With {.Interval = 100}
 
     ''' <summary>
@@ -102,9 +103,12 @@ Module Harness
     Private Sub Watch_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Watch.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
             ' Progress dialogs have no button to press and close themselves.
-            If Not f.Visible OrElse Not f.Modal OrElse FindAll(Of Button)(f).Count = 0 Then Continue For
+            If Not f.Visible OrElse Not f.Modal OrElse FindAll(Of Button)(f).Count = 0 OrElse Answered.Contains(f) Then Continue For
             If Pending.Count > 0 AndAlso Pending(0)(f) Then
                 Pending.RemoveAt(0)
+                ' An answer may leave its dialog open for the program to close: it is not
+                ' answered again until it has been hidden.
+                If f.Visible AndAlso Answered.Add(f) Then AddHandler f.VisibleChanged, AddressOf Hidden
             ElseIf f.Visible Then
                 ' Nothing waits for this dialog: note it and close it so the run goes on.
                 Unexpected.Add(f.GetType.Name & ": " & f.Text)
@@ -112,6 +116,13 @@ Module Harness
             End If
             Return
         Next
+    End Sub
+
+    Private Sub Hidden(ByVal sender As Object, ByVal e As EventArgs)
+        Dim f As Form = DirectCast(sender, Form)
+        If f.Visible Then Return
+        Answered.Remove(f)
+        RemoveHandler f.VisibleChanged, AddressOf Hidden
     End Sub
 
     ''' <summary>
@@ -159,6 +170,7 @@ Module Harness
         tests.AddRange(LibraryTests.All)
         tests.AddRange(LoadTests.All)
         tests.AddRange(ConvertTests.All)
+        tests.AddRange(WindowTests.All)
         Watch.Start()
         Dim passed, failed As Integer
         ' TESTS=word runs only the tests whose names hold it.
