@@ -32,6 +32,16 @@ Module Inputs
         Return file
     End Function
 
+    ''' <summary>
+    ''' NTSC film: 23.976 pictures that mencoder flags for 3:2 pulldown (soft telecine).
+    ''' </summary>
+    Function MakeTelecine() As String
+        Dim folder As String = NewFolder()
+        Run("ffmpeg", "-v fatal -y -f lavfi -i testsrc=size=720x480:rate=24000/1001 -t 3 -c:v mpeg2video -b:v 3M -aspect 4:3 -f mpeg2video """ & Path.Combine(folder, "film.m2v") & """")
+        Run("mencoder", """" & Path.Combine(folder, "film.m2v") & """ -really-quiet -of mpeg -mpegopts format=dvd:tsaf:telecine -ovc copy -nosound -ofps 24000/1001 -o """ & Path.Combine(folder, "telecine.mpg") & """")
+        Return Path.Combine(folder, "telecine.mpg")
+    End Function
+
     Function MakeDvd() As String
         Dim folder As String = NewFolder()
         Using picture As New Bitmap(200, 40)

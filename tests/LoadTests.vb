@@ -5,6 +5,7 @@ Module LoadTests
     Function All() As KeyValuePair(Of String, Action)()
         Return {New KeyValuePair(Of String, Action)("IN: a program stream's AC3, MPA and LPCM tracks, audio types and the preview", AddressOf InLoadsProgramStream),
                 New KeyValuePair(Of String, Action)("IN: a transport stream's PID track and its delay", AddressOf InLoadsTransportStream),
+                New KeyValuePair(Of String, Action)("IN: soft-telecined NTSC is indexed as FILM, its pulldown undone", AddressOf InReadsTelecineAsFilm),
                 New KeyValuePair(Of String, Action)("IN: an index already in TEMP is used again", AddressOf InReusesIndex),
                 New KeyValuePair(Of String, Action)("IN: STOP while indexing removes the truncated files", AddressOf StopWhileIndexing),
                 New KeyValuePair(Of String, Action)("IN: a DVD title's subtitles, track and type", AddressOf SubtitlesFromDvd),
@@ -45,6 +46,15 @@ Module LoadTests
         Check(MOVIE(c).INDEX_STREAMTYPE = 2 And MOVIE(c).INDEX_PICTURESIZE_Y = 576 And MOVIE(c).INDEX_FRAMERATE = 25, "transport index read " & MOVIE(c).INDEX_STREAMTYPE & " " & MOVIE(c).INDEX_PICTURESIZE_Y & " " & MOVIE(c).INDEX_FRAMERATE)
         Check(f.comboAUDIO.Items(0).ToString = " 101 1ch 224K MPA" And MOVIE(c).AUDIO_TRACK = "101", f.comboAUDIO.Items(0).ToString)
         Check(f.comboAUDIOTYPE.Items.Count = 3, "no AC3 to keep")
+        CloseForm1()
+    End Sub
+
+    Sub InReadsTelecineAsFilm()
+        Dim f As Form1 = OpenForm1()
+        LoadMovie(f, MakeTelecine())
+        Dim index As String = File.ReadAllText(MOVIE(c).INPUT_FOLDER_TEMP.Replace("\", "/") & "telecine.d2v")
+        Check(MOVIE(c).INDEX_ENDTYPE = "FILM" And MOVIE(c).INDEX_ENDVALUE = 100 And MOVIE(c).INDEX_MOVIE_TYPE = "FILM", "FILM share read")
+        Check(index.Contains("Field_Operation=1") And index.Contains("Frame_Rate=23976 (24000/1001)") And MOVIE(c).FPS = 23976, "pulldown undone")
         CloseForm1()
     End Sub
 
