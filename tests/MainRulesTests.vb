@@ -35,14 +35,11 @@ Module MainRulesTests
     End Sub
 
     Sub StartStopsOnMissingSource()
+        Dim movieFile As String = MakeMovie("movie.vob", "-map 1 -c:a ac3")
         Dim f As Form1 = OpenForm1()
+        WindowTests.QueueJobs(f, movieFile, "movie")
+        File.Delete(movieFile)
         Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Control Panel\Desktop", "ScreenSaveActive", "1")
-        MOVIE(0).INPUT_FOLDER = Path.Combine(Path.GetTempPath, "gone") & "/"
-        MOVIE(0).INPUT_FILE_MPG = "movie.vob"
-        MOVIE(0).OUTPUT_FILE_AVI = "movie.avi"
-        f.listBATCH.Items.Add("movie.avi")
-        c = 1
-        f.bSTART.Enabled = True
         f.bSTART.PerformClick()
         Check(f.ListBox1.Items(f.ListBox1.Items.Count - 1).ToString.Contains("SOURCE FILE DOES NOT EXISTS"), "stop not logged")
         Check(c = 0 And f.listBATCH.Items.Count = 0 And f.bSTART.Text = "START", "batch cleared")
@@ -51,27 +48,25 @@ Module MainRulesTests
     End Sub
 
     Sub AddRefusesTakenOutput()
+        Dim movieFile As String = MakeMovie("movie.vob", "-map 1 -c:a ac3")
+        Dim output As String = Path.ChangeExtension(movieFile, "avi")
         Dim f As Form1 = OpenForm1()
         Dim shown As New List(Of String)
-        Dim folder As String = Path.Combine(Path.GetTempPath, "out") & "/"
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(folder & "exists.avi", "")
-        MOVIE(0).OUTPUT_FOLDER = folder : MOVIE(0).OUTPUT_FILE_AVI = "exists.avi"
+        File.WriteAllText(output, "")
+        LoadMovie(f, movieFile)
         Answer(InfoAnswer(shown))
-        f.bADD.Enabled = True
+        f.TabControl1.SelectedIndex = 0
         f.bADD.PerformClick()
-        Pump(Function() shown.Count = 1)
         Check(shown(0).Contains("already exists") And c = 0 And f.listBATCH.Items.Count = 0, "existing output: " & shown(0))
 
         ' A second job writing the same new file as the first is refused too.
-        MOVIE(0).OUTPUT_FILE_AVI = "new.avi"
-        MOVIE(1).OUTPUT_FOLDER = folder : MOVIE(1).OUTPUT_FILE_AVI = "NEW.avi"
-        c = 1
+        File.Delete(output)
+        WindowTests.QueueJobs(f, movieFile, "MOVIE")
+        LoadMovie(f, movieFile)
         Answer(InfoAnswer(shown))
+        f.TabControl1.SelectedIndex = 0
         f.bADD.PerformClick()
-        Pump(Function() shown.Count = 2)
         Check(shown(1).Contains("already been chosen") And c = 1, "queued output: " & shown(1))
-        c = 0
         CloseForm1()
     End Sub
 
