@@ -1,8 +1,8 @@
 # Stand-in for the Windows host the program expects, sourced by the start script and the tests.
 # host_build builds both parts and the MCI stand-in; host_layout DIR lays out what the program
 # looks for (machine registry with the codecs, PROCESSOR_IDENTIFIER, MONO_IOMAP, /avisynth.dll,
-# /vobsub.dll, the tools under their Windows names in DIR, PATH, libwinmm.so) for a program
-# that runs from DIR.
+# /vobsub.dll, the tools under their Windows names in DIR, the addresses the About dialog opens,
+# PATH, libwinmm.so) for a program that runs from DIR.
 STUBS=$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)
 ROOT=$(dirname "$STUBS")
 PROGRAM_DIR=$ROOT/001_aviNET/src/bin/Debug/net48
