@@ -100,8 +100,7 @@ Module WindowTests
         For Each name As String In names
             LoadMovie(f, movieFile)
             ChooseOutput(f, Path.Combine(Path.GetDirectoryName(movieFile), name))
-            f.comboQUANT.SelectedIndex = 4
-            ConvertTests.AddJob(f, Nothing, Sub() Exit Sub)
+            ConvertTests.AddJob(f, Nothing, Sub() f.comboQUANT.SelectedIndex = 4)
         Next
     End Sub
 
