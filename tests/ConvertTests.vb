@@ -41,10 +41,10 @@ Module ConvertTests
     End Sub
 
     ''' <summary>
-    ''' What ffprobe says of the output: FourCC, frame size, audio codec and bitrate, length.
+    ''' What ffprobe says of the output: FourCC, frame size, audio codec and bitrate, lengths.
     ''' </summary>
     Function Probe(ByVal file As String) As String
-        Dim info As New ProcessStartInfo("ffprobe", "-v error -show_entries stream=codec_type,codec_name,codec_tag_string,width,height,bit_rate:format=duration -of compact """ & file & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim info As New ProcessStartInfo("ffprobe", "-v error -show_entries stream=codec_type,codec_name,codec_tag_string,width,height,bit_rate,duration:format=duration -of compact """ & file & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(info)
             Return p.StandardOutput.ReadToEnd
         End Using
@@ -74,7 +74,7 @@ Module ConvertTests
     End Sub
 
     Sub TwoJobsDivx()
-        Dim first As String = MakeMovie("first.vob", "-map 1 -c:a mp2 -b:a 224k")
+        Dim first As String = MakeMovie("first.vob", "-map 1 -c:a mp2 -b:a 224k -ac 2")
         Dim second As String = MakeMovie("second.vob", "-map 1 -c:a pcm_s16be -ac 2")
         Dim f As Form1 = OpenForm1()
         AddJob(f, first, Sub()
@@ -90,6 +90,7 @@ Module ConvertTests
         RunBatch(f)
         Dim probed As String = Probe(Path.ChangeExtension(first, "avi"))
         Check(probed.Contains("codec_tag_string=DIVX|width=" & MOVIE(0).SCREEN_WIDTH & "|height=" & MOVIE(0).SCREEN_HEIGHT) And probed.Contains("codec_name=mp3") And probed.Contains("bit_rate=160000"), probed)
+        Check(Math.Abs(Seconds(probed.Substring(probed.IndexOf("codec_name=mp3"))) - 3) < 0.3, "MP3 length " & probed)
         probed = Probe(Path.ChangeExtension(second, "avi"))
         Check(probed.Contains("codec_tag_string=DIVX") And probed.Contains("codec_name=mp3") And probed.Contains("bit_rate=192000"), probed)
         Check(f.ListBox1.Items.Cast(Of String).Count(Function(l) l.StartsWith("   IN: ")) = 2, "both jobs logged")

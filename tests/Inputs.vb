@@ -2,7 +2,7 @@ Imports System.Drawing
 
 ''' <summary>
 ''' Inputs made at test time: a few seconds of PAL test picture with tone, muxed by ffmpeg, and a
-''' DVD title set with a subtitle stream made by spumux and dvdauthor.
+''' DVD title set with two subtitle streams, English and French, made by spumux and dvdauthor.
 ''' </summary>
 Module Inputs
 
@@ -53,7 +53,7 @@ Module Inputs
         File.WriteAllText(Path.Combine(folder, "subs.xml"), "<subpictures format=""PAL""><stream><spu start=""00:00:00.50"" end=""00:00:02.50"" image=""" & Path.Combine(folder, "sub.png") & """ xoffset=""260"" yoffset=""500"" /></stream></subpictures>")
         Dim movie As String = Path.Combine(folder, "movie.mpg")
         Run("ffmpeg", "-v fatal -y -f lavfi -i testsrc=size=720x576:rate=25 -f lavfi -i sine=sample_rate=48000 -t 3 -c:v mpeg2video -b:v 3M -aspect 16:9 -c:a ac3 -b:a 192k -f dvd """ & movie & """")
-        Run("bash", "-c ""cd '" & folder & "' && spumux -s0 subs.xml < movie.mpg > subs.mpg 2>/dev/null && dvdauthor -o dvd -t -a ac3+en -s en subs.mpg 2>/dev/null""")
+        Run("bash", "-c ""cd '" & folder & "' && spumux -s0 subs.xml < movie.mpg > en.mpg 2>/dev/null && spumux -s1 subs.xml < en.mpg > subs.mpg 2>/dev/null && dvdauthor -o dvd -t -a ac3+en -s en,fr subs.mpg 2>/dev/null""")
         Return Path.Combine(folder, "dvd", "VIDEO_TS", "VTS_01_1.VOB")
     End Function
 

@@ -96,10 +96,10 @@ Module LoadTests
         Check(Not File.Exists(temp & "subs.idx") And Not File.Exists(temp & "subs.temp") And Not MovieLoaded, "extraction stopped")
 
         LoadMovie(f, vob)
-        Check(String.Join("|", f.comboSUBS.Items.Cast(Of String)) = " No Subtitles Selected| Subtitle: 00 English [EN]", String.Join("|", f.comboSUBS.Items.Cast(Of String)))
-        f.comboSUBS.SelectedIndex = 1
+        Check(String.Join("|", f.comboSUBS.Items.Cast(Of String)) = " No Subtitles Selected| Subtitle: 00 English [EN]| Subtitle: 01 French [FR]", String.Join("|", f.comboSUBS.Items.Cast(Of String)))
+        f.comboSUBS.SelectedIndex = 2
         Pump(Function() MovieLoaded And f.previewSCREEN.Visible)
-        Check(MOVIE(c).SUBS_PRESENT And File.ReadAllText(temp & "subs.idx").Contains("langidx: 0") And Script.Contains("VobSub("), "track chosen")
+        Check(MOVIE(c).SUBS_PRESENT And File.ReadAllText(temp & "subs.idx").Contains("langidx: 1") And Script.Contains("VobSub("), "French track chosen")
         f.comboSUBSTYPE.SelectedIndex = 1
         Check(MOVIE(c).SUBS_TYPE = "FORCE" And File.ReadAllText(temp & "subs.idx").Contains("forced subs: ON"), "forced subtitles")
         f.comboSUBS.SelectedIndex = 0
@@ -198,6 +198,8 @@ Module LoadTests
         Check(Mci("STATUS MOVIE VOLUME") = "250", "volume min")
         f.MenuPreview_MUTE.PerformClick()
         Check(Mci("STATUS MOVIE VOLUME") = "0", "mute")
+        f.comboWIDTH.SelectedIndex = 3
+        Check(Mci("STATUS MOVIE VOLUME") = "0", "mute kept by the rebuilt preview")
         f.MenuPreview_MAX.PerformClick()
         Check(Mci("STATUS MOVIE VOLUME") = "1000" And avi.NET.My.MySettings.Default.VOLUME = 1000, "volume max")
         Pump(Function() f.lTIME.Text.StartsWith("0:00:1"))

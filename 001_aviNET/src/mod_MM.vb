@@ -119,6 +119,8 @@ Module mod_MM
             MessageBox.Show("Routine - [MOVIE_OPEN_IN_WINDOW]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End If
         If Not retVal = 0 Then CRITICAL_ERROR = True
+        ' A new device opens at full volume, so the saved level is applied again.
+        If retVal = 0 Then MOVIE_SET_VOLUME(My.Settings.VOLUME)
     End Sub
 
     Public Sub MOVIE_PLAY()
