@@ -8,7 +8,7 @@ Module LoadTests
                 New KeyValuePair(Of String, Action)("IN: soft-telecined NTSC is indexed as FILM, its pulldown undone", AddressOf InReadsTelecineAsFilm),
                 New KeyValuePair(Of String, Action)("IN: an index already in TEMP is used again", AddressOf InReusesIndex),
                 New KeyValuePair(Of String, Action)("IN: STOP while indexing removes the truncated files", AddressOf StopWhileIndexing),
-                New KeyValuePair(Of String, Action)("IN: a DVD title's subtitles, track and type", AddressOf SubtitlesFromDvd),
+                New KeyValuePair(Of String, Action)("IN: a DVD title's subtitles, track and type; per-PGC VOBs share its IFO", AddressOf SubtitlesFromDvd),
                 New KeyValuePair(Of String, Action)("picture: width, height, trims, autocrop and smooth", AddressOf PictureSettings),
                 New KeyValuePair(Of String, Action)("picture: deinterlace, asked for a FILM source", AddressOf Deinterlace),
                 New KeyValuePair(Of String, Action)("picture: forced aspect ratio", AddressOf ForcedRatio),
@@ -104,6 +104,16 @@ Module LoadTests
         Check(MOVIE(c).SUBS_TYPE = "FORCE" And File.ReadAllText(temp & "subs.idx").Contains("forced subs: ON"), "forced subtitles")
         f.comboSUBS.SelectedIndex = 0
         Check(Not MOVIE(c).SUBS_PRESENT And File.ReadAllText(temp & "subs.idx").Contains("forced subs: OFF") And Not Script.Contains("VobSub("), "no subtitles")
+
+        ' Per-PGC VOB files of one title set each find its IFO, which stays under its own name.
+        Dim folder As String = Path.GetDirectoryName(vob)
+        File.Move(vob, Path.Combine(folder, "VTS_01_PGC_01_1.VOB"))
+        File.Copy(Path.Combine(folder, "VTS_01_PGC_01_1.VOB"), Path.Combine(folder, "VTS_01_PGC_02_1.VOB"))
+        For Each pgc As String In {"VTS_01_PGC_01_1.VOB", "VTS_01_PGC_02_1.VOB"}
+            LoadMovie(f, Path.Combine(folder, pgc))
+            Check(f.comboSUBS.Items.Count = 3, pgc & ": " & String.Join("|", f.comboSUBS.Items.Cast(Of String)))
+        Next
+        Check(File.Exists(Path.Combine(folder, "VTS_01_0.IFO")), "the title set's IFO kept")
         CloseForm1()
     End Sub
 

@@ -11,7 +11,7 @@ Module WindowTests
                 New KeyValuePair(Of String, Action)("shutdown: CANCEL stops the countdown, zero asks the shutdown stand-in", AddressOf ShutdownCountdown),
                 New KeyValuePair(Of String, Action)("tray: minimise to the icon and back", AddressOf Tray),
                 New KeyValuePair(Of String, Action)("About from both menus, with its three links", AddressOf About),
-                New KeyValuePair(Of String, Action)("closing removes the temp files, and is refused while converting", AddressOf Closing)}
+                New KeyValuePair(Of String, Action)("closing removes the temp files, and is refused while converting, leaving the job alone", AddressOf Closing)}
     End Function
 
     Function Setting() As avi.NET.My.MySettings
@@ -257,9 +257,12 @@ Module WindowTests
         ConvertTests.AddJob(f, MakeMovie("long.vob", "-map 1 -c:a ac3", seconds:=60), Sub() f.comboBITRATE.SelectedIndex = 6)
         f.bSTART.PerformClick()
         Pump(Function() f.labelPROGRESS.Text.StartsWith("Encoding Video:"), 120)
+        Dim running As String = MOVIE(c).INPUT_FOLDER_TEMP.Replace("\", "/") & "_V.avi"
+        Pump(Function() File.Exists(running))
         f.Close()
         Application.DoEvents()
         Check(f.Visible And Not f.IsDisposed And f.bSTART.Text = "STOP!", "close refused while converting")
+        Check(File.Exists(running) And f.panelPROGRESS.Visible, "the running job keeps its files and progress")
         f.bSTART.PerformClick()
         Pump(Function() f.bIN.Enabled, 60)
         CloseForm1()

@@ -35,6 +35,8 @@ Partial Public Class Form1
         OUTPUT_FILE = """" & MOVIE(c).INPUT_FOLDER_TEMP & "_A.mp3""" 'DESTINATION
 
         'EXECUTE CLI PROCESS & CAPTURE STDOUT STREAM
+        ' The previous run's process is released before a new one takes its place.
+        If lameCLI IsNot Nothing Then lameCLI.Dispose()
         lameCLI = New Process
         With lameCLI.StartInfo
             .FileName = "Files\lame.exe"
@@ -126,6 +128,7 @@ Partial Public Class Form1
         OUTPUT_FILE = """" & MOVIE(c).INPUT_FOLDER_TEMP & "_A.mp3""" 'DESTINATION
 
         'EXECUTE CLI PROCESS & CAPTURE STDOUT STREAM
+        If lame2CLI IsNot Nothing Then lame2CLI.Dispose()
         lame2CLI = New Process
         With lame2CLI.StartInfo
             .FileName = "Files\lame.exe"
@@ -200,6 +203,7 @@ Partial Public Class Form1
         OUTPUT_FILE = """" & MOVIE(c).INPUT_FOLDER_TEMP & "_A.mp3""" 'DESTINATION
 
         'EXECUTE CLI PROCESS & CAPTURE STDOUT STREAM
+        If lame3CLI IsNot Nothing Then lame3CLI.Dispose()
         lame3CLI = New Process
         With lame3CLI.StartInfo
             .FileName = "Files\lame.exe"
@@ -663,6 +667,7 @@ Partial Public Class Form1
         OUTPUT_FILE = """" & MOVIE(c).INPUT_FOLDER_TEMP & "_V.avi""" 'DESTINATION
 
         'EXECUTE CLI PROCESS & CAPTURE STDOUT STREAM
+        If pass11CLI IsNot Nothing Then pass11CLI.Dispose()
         pass11CLI = New Process
         With pass11CLI.StartInfo
             .FileName = "Files\avs2avi.exe"
@@ -682,6 +687,7 @@ Partial Public Class Form1
         ' avs2avi progress is read from standard output, unlike lame, which reports on standard
         ' error.
         pass11CLI.BeginOutputReadLine() '<= IMPORTANT SEE [pass11Handler]
+        pass11CLI.BeginErrorReadLine()
 
         While pass11CLI.HasExited = False 'NOT FINISHED YET
             Threading.Thread.Sleep(10)
@@ -697,6 +703,8 @@ Partial Public Class Form1
 
         'BACKGROUNDWORKER: EXIT THREAD
         If PASS1_1.CancellationPending = True Then e.Cancel = True
+        ' A failed encoder takes the cleanup path too, as e.Error.
+        If Not e.Cancel AndAlso pass11CLI.ExitCode <> 0 Then Throw New Exception("avs2avi.exe failed with exit code " & pass11CLI.ExitCode)
 
     End Sub
 

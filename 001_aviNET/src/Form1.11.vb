@@ -43,6 +43,8 @@ Partial Public Class Form1
             audioCL = "--audio " & "o" & MOVIE(c).AUDIO_DELAY & " " & Chr(34) & MOVIE(c).INPUT_FOLDER_TEMP & "_A.ac3" & Chr(34)
         End If
 
+        ' The previous run's process is released before a new one takes its place.
+        If muxCLI IsNot Nothing Then muxCLI.Dispose()
         muxCLI = New Process
         With muxCLI.StartInfo
             .FileName = "Files\DivXMux.exe"

@@ -91,8 +91,8 @@ Partial Public Class Form1
         ' not stop the form from closing.
         On Error Resume Next
         ' The button caption doubles as the running flag. While it reads "STOP!" the close is
-        ' cancelled, but the cleanup below still runs.
-        If bSTART.Text = "STOP!" Then e.Cancel = True
+        ' cancelled and nothing is cleaned up, so the running job keeps its files.
+        If bSTART.Text = "STOP!" Then e.Cancel = True : Exit Sub
         panelPROGRESS.Visible = False : labelPROGRESS.Refresh() : System.Threading.Thread.Sleep(10) : Application.DoEvents()
         MOVIE_CLOSE_ALL()
         ' Temp files are named from the INPUT_FOLDER_TEMP prefix plus a suffix. Only the entry at

@@ -146,6 +146,8 @@ Partial Public Class Form1
         ' .d2v.
         outputFile = Chr(34) + MOVIE(c).INPUT_FOLDER_TEMP + Path.GetFileNameWithoutExtension(MOVIE(c).INPUT_FILE_D2V) + Chr(34)
 
+        ' The previous run's process is released before a new one takes its place.
+        If indexCLI IsNot Nothing Then indexCLI.Dispose()
         indexCLI = New Process
         With indexCLI.StartInfo
             .FileName = "DGIndex\DGIndex.exe"

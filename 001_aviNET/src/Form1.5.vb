@@ -97,7 +97,7 @@ Partial Public Class Form1
                     ' positions read below depend on this exact naming. The stream-type 1 layout
                     ' has one field fewer in front than the other layout.
                     audiostr = Path.GetFileNameWithoutExtension(AudioTracks(m)).Replace(Path.GetFileNameWithoutExtension(MOVIE(c).INPUT_FILE_MPG) & " ", String.Empty).Split(" "c)
-                    Select Case Path.GetExtension(AudioTracks(m))
+                    Select Case Path.GetExtension(AudioTracks(m)).ToLower
                         Case ".ac3"
                             If MOVIE(c).INDEX_STREAMTYPE = 1 Then ' VBR-format of ID
                                 ' The last field must be at least 3 characters long, or Substring
@@ -180,7 +180,7 @@ Partial Public Class Form1
 
     ''' <summary>
     ''' Sets INPUT_FILE_IFO as a side effect. Returns True only when an IFO under that name exists,
-    ''' possibly after renaming the short-form IFO.
+    ''' possibly after copying the short-form IFO.
     ''' </summary>
     Private Function SUBS_IFO_OK() As Boolean
 
@@ -210,9 +210,9 @@ Partial Public Class Form1
         ' look for alternative versions of IFO or VOB file
         Dim temp_file_ifo As String = Path.GetFileNameWithoutExtension(MOVIE(c).INPUT_FILE_MPG).Substring(0, (MOVIE(c).INPUT_FILE_MPG.Length - 12)) & "0.IFO"
         If File.Exists(MOVIE(c).INPUT_FOLDER & temp_file_ifo) Then 'If file exists
-            ' This renames the file in the input folder. Afterwards only the full-form IFO name
-            ' exists there.
-            File.Move(MOVIE(c).INPUT_FOLDER & temp_file_ifo, MOVIE(c).INPUT_FOLDER & MOVIE(c).INPUT_FILE_IFO)
+            ' This copies the file in the input folder under the full-form IFO name. The short
+            ' name stays for the title set's other VOB files.
+            File.Copy(MOVIE(c).INPUT_FOLDER & temp_file_ifo, MOVIE(c).INPUT_FOLDER & MOVIE(c).INPUT_FILE_IFO)
             temp_file_ifo = Nothing
             Return True
         End If
@@ -295,6 +295,8 @@ Partial Public Class Form1
         Dim cmdline As String = MOVIE(c).INPUT_FOLDER_TEMP & "subs.temp"
 
         ' create a new CliOUT process
+        ' The previous run's process is released before a new one takes its place.
+        If subtitlesCLI IsNot Nothing Then subtitlesCLI.Dispose()
         subtitlesCLI = New System.Diagnostics.Process()
         With subtitlesCLI.StartInfo
             .FileName = "rundll32"

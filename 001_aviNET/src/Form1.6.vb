@@ -33,7 +33,7 @@ Partial Public Class Form1
         If MOVIE(c).OUTPUT_FOLDER.EndsWith(Path.DirectorySeparatorChar) = False Then MOVIE(c).OUTPUT_FOLDER += Path.DirectorySeparatorChar
 
         'add extension if missing
-        If Path.GetExtension(MOVIE(c).OUTPUT_FILE_AVI) <> ".avi" Then MOVIE(c).OUTPUT_FILE_AVI += ".avi"
+        If Path.GetExtension(MOVIE(c).OUTPUT_FILE_AVI).ToLower <> ".avi" Then MOVIE(c).OUTPUT_FILE_AVI += ".avi"
 
         'display selected filename in gui
         textAVI.Text = " " & MOVIE(c).OUTPUT_FILE_AVI
@@ -92,6 +92,7 @@ Partial Public Class Form1
 
         Dim t As Integer
         Dim i As Integer
+        Dim binr As StreamReader = Nothing
 
         Try
 
@@ -107,7 +108,7 @@ Partial Public Class Form1
             End If
 
             'open job data file
-            Dim binr As StreamReader = File.OpenText(PROGRAM_DATA + "\avi.NET.joblist")
+            binr = File.OpenText(PROGRAM_DATA + "\avi.NET.joblist")
 
             'read no important lines
             binr.ReadLine()
@@ -220,6 +221,8 @@ Partial Public Class Form1
             listBATCH.SelectedIndex = -1
 
         Catch ex As Exception
+            ' A list that does not parse is closed here, so it is not left locked.
+            If binr IsNot Nothing Then binr.Close()
             GlobalErrorHandler(ex)
         End Try
 
@@ -236,6 +239,7 @@ Partial Public Class Form1
         Dim i As Integer
         Dim b As Integer
         Dim bins As StreamWriter
+        Dim bint As StreamReader = Nothing
 
         Try
 
@@ -246,7 +250,7 @@ Partial Public Class Form1
             If File.Exists(PROGRAM_DATA + "\avi.NET.joblist") = True Then
 
                 'open jobs file
-                Dim bint As StreamReader = File.OpenText(PROGRAM_DATA + "\avi.NET.joblist")
+                bint = File.OpenText(PROGRAM_DATA + "\avi.NET.joblist")
 
                 'read no important lines
                 bint.ReadLine()
@@ -351,6 +355,7 @@ Partial Public Class Form1
             listBATCH.SelectedIndex = -1
 
         Catch ex As Exception
+            If bint IsNot Nothing Then bint.Close()
             GlobalErrorHandler(ex)
         End Try
 
@@ -438,7 +443,7 @@ Partial Public Class Form1
     Private Sub textSIZE_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles textSIZE.Leave
 
         'min/max
-        If textSIZE.Text = String.Empty Then textSIZE.Text = "1"
+        If Not Integer.TryParse(textSIZE.Text, Nothing) Then textSIZE.Text = "1"
         If Integer.Parse(textSIZE.Text) < 1 Then textSIZE.Text = "1"
         If Integer.Parse(textSIZE.Text) > 2040 Then textSIZE.Text = "2040"
 
@@ -545,7 +550,7 @@ Partial Public Class Form1
     Private Sub textBITRATE_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles textBITRATE.Leave
 
         'min/max
-        If textBITRATE.Text = String.Empty Then textBITRATE.Text = "128"
+        If Not Integer.TryParse(textBITRATE.Text, Nothing) Then textBITRATE.Text = "128"
         If Integer.Parse(textBITRATE.Text) < 128 Then textBITRATE.Text = "128"
         If Integer.Parse(textBITRATE.Text) > 5120 Then textBITRATE.Text = "5120"
 

@@ -16,7 +16,7 @@ Partial Public Class Form1
             ' rest on spaces; the token positions used below depend on that layout.
             AUDIOINFO = Path.GetFileNameWithoutExtension(AudioTracks(comboAUDIO.SelectedIndex)).Replace(Path.GetFileNameWithoutExtension(MOVIE(c).INPUT_FILE_MPG) & " ", String.Empty).Split(New Char() {" "c})
 
-            Select Case Path.GetExtension(AudioTracks(comboAUDIO.SelectedIndex))
+            Select Case Path.GetExtension(AudioTracks(comboAUDIO.SelectedIndex)).ToLower
                 Case ".ac3"
 
                     ' With stream type 1 the track name is token 0 without its first character, so

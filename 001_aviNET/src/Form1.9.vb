@@ -50,9 +50,8 @@ Partial Public Class Form1
 
         'FORMAT AND DISPLAY AUDIO INFO
         If MOVIE(c).AUDIO_PRESENT Then
-            ' With the default Option Compare Binary these matches are case-sensitive, so ".AC3"
-            ' logs nothing here.
-            Select Case Path.GetExtension(MOVIE(c).AUDIO_FILENAME)
+            ' The extension is lower-cased, so ".AC3" logs as AC3 too.
+            Select Case Path.GetExtension(MOVIE(c).AUDIO_FILENAME).ToLower
                 Case Is = ".ac3"
                     ListBox1.Items.Add("       AC3 Audio")
                 Case Is = ".mpa"
@@ -208,7 +207,7 @@ Partial Public Class Form1
         End If
 
         'DETERMINE THE CORRECT ACTION FOR AUDIO ENCODING
-        Select Case Path.GetExtension(MOVIE(c).AUDIO_FILENAME)
+        Select Case Path.GetExtension(MOVIE(c).AUDIO_FILENAME).ToLower
 
             Case Is = ".ac3"
 
@@ -411,6 +410,8 @@ Partial Public Class Form1
         _output = Chr(34) & MOVIE(c).INPUT_FOLDER_TEMP & "_A.wav" & Chr(34)
 
         'OPEN ACTIVETASK
+        ' The previous run's process is released before a new one takes its place.
+        If azidCLI IsNot Nothing Then azidCLI.Dispose()
         azidCLI = New Process
 
         With azidCLI.StartInfo
@@ -521,6 +522,7 @@ Partial Public Class Form1
         _input = Chr(34) & MOVIE(c).INPUT_FOLDER_TEMP & "_A.wav" & Chr(34)
 
         'OPEN ACTIVETASK
+        If normCLI IsNot Nothing Then normCLI.Dispose()
         normCLI = New Process
 
         With normCLI.StartInfo

@@ -37,6 +37,8 @@ Partial Public Class Form1
         strInput = """" & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).INPUT_FILE_AVS & """"
         strOutput = """" & MOVIE(c).INPUT_FOLDER_TEMP & "_V.avi" & """"
 
+        ' The previous run's process is released before a new one takes its place.
+        If pass12CLI IsNot Nothing Then pass12CLI.Dispose()
         pass12CLI = New Process
         With pass12CLI.StartInfo
             .FileName = "Files\avs2avi.exe"
@@ -53,6 +55,8 @@ Partial Public Class Form1
         pass12CLI.Start() 'LAUNCH THE CLI.
         ' Asynchronous reading may only begin after Start. Each line then reaches pass12Handler.
         pass12CLI.BeginOutputReadLine() 'START READING 
+        ' Standard error is drained as well, so a full error pipe can't block the encoder.
+        pass12CLI.BeginErrorReadLine()
         'BEGIN WATCHING FOR CANCELLATION WHILE THE JOB IS PROCESSING
         While Not pass12CLI.HasExited
             'Prevents GUI from freezing by slowing process loop with Sleep().
@@ -73,6 +77,9 @@ Partial Public Class Form1
         If PASS1_2.CancellationPending Then
             ' Marks the result as cancelled so RunWorkerCompleted takes the cleanup path.
             e.Cancel = True
+        ElseIf pass12CLI.ExitCode <> 0 Then
+            ' A failed encoder takes the cleanup path too, as e.Error.
+            Throw New Exception("avs2avi.exe failed with exit code " & pass12CLI.ExitCode)
         End If
     End Sub
 
@@ -105,8 +112,9 @@ Partial Public Class Form1
         End With
 
         ' Average speed with one second taken off the elapsed time and one frame per second added
-        ' back. For example, 3000 frames in 61 seconds gives 3000 / 60 + 1 = 51.
-        MOVIE(c).DURATION_FPS1 = CInt(MOVIE(c).FRAMES / (_dTime.TotalSeconds - 1) + 1)
+        ' back. For example, 3000 frames in 61 seconds gives 3000 / 60 + 1 = 51. A pass of two
+        ' seconds or less counts as one second, so the divisor never reaches zero.
+        MOVIE(c).DURATION_FPS1 = CInt(MOVIE(c).FRAMES / Math.Max(_dTime.TotalSeconds - 1, 1) + 1)
         'LOG END TIME AND DURATION
         ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
         ' The last log entry, the pass-in-progress line, was just removed and is replaced here by
@@ -170,6 +178,7 @@ Partial Public Class Form1
         ' from this path.
         strOutput = """" & MOVIE(c).INPUT_FOLDER_TEMP & "_V.avi" & """"
 
+        If pass22CLI IsNot Nothing Then pass22CLI.Dispose()
         pass22CLI = New Process
         With pass22CLI.StartInfo
             .FileName = "Files\avs2avi.exe"
@@ -184,6 +193,7 @@ Partial Public Class Form1
 
         pass22CLI.Start() 'LAUNCH THE CLI.
         pass22CLI.BeginOutputReadLine() 'START READING 
+        pass22CLI.BeginErrorReadLine()
         'BEGIN WATCHING FOR CANCELLATION WHILE THE JOB IS PROCESSING
         While Not pass22CLI.HasExited
             'Prevents GUI from freezing by slowing process loop with Sleep().
@@ -200,6 +210,8 @@ Partial Public Class Form1
         End If
         If PASS2_2.CancellationPending Then
             e.Cancel = True
+        ElseIf pass22CLI.ExitCode <> 0 Then
+            Throw New Exception("avs2avi.exe failed with exit code " & pass22CLI.ExitCode)
         End If
     End Sub
 
@@ -229,7 +241,7 @@ Partial Public Class Form1
 
         ' Same speed estimate as pass 1, timed from the reset of _sTimeV when pass 2 started. For
         ' example, 3000 frames in 61 seconds gives 51.
-        MOVIE(c).DURATION_FPS2 = CInt(MOVIE(c).FRAMES / (_dTime.TotalSeconds - 1) + 1)
+        MOVIE(c).DURATION_FPS2 = CInt(MOVIE(c).FRAMES / Math.Max(_dTime.TotalSeconds - 1, 1) + 1)
         'LOG END TIME AND DURATION
         ListBox1.Items.RemoveAt(ListBox1.Items.Count - 1)
         ListBox1.Items.Add("VIDEO: Completed [" & MOVIE(c).DURATION_VIDEO & "]" & " SPEED: " & MOVIE(c).DURATION_FPS2 & "FPS")

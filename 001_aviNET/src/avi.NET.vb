@@ -142,9 +142,9 @@ Partial Public Class Form1
 
         ' calculate total bit-rate
         TotalBits = CType(Long.Parse(textSIZE.Text) * 1024 ^ 2 * 8, Long)
-        ' LENGTH is in milliseconds. A length under 500 ms rounds to 0 seconds, and the division
-        ' below then cannot convert to Long and throws.
-        MovieLengthSeconds = CType(MOVIE(c).LENGTH / 1000, Long)
+        ' LENGTH is in milliseconds. A length under 500 ms rounds to 0 seconds and is counted as
+        ' one, so the division below stays finite.
+        MovieLengthSeconds = Math.Max(CType(MOVIE(c).LENGTH / 1000, Long), 1)
 
         ' calculate audio bitrate
         AudioBitrateBits = CType(MOVIE(c).AUDIO_BITRATE * 1000 * MovieLengthSeconds, Long)
@@ -261,8 +261,8 @@ Partial Public Class Form1
             Thread.Sleep(100)
             Application.DoEvents()
 
-            ' delete log files from application directory
-            Dim FILES() As String = Directory.GetFiles(Application.StartupPath, "*.TXT")
+            ' delete log files from application directory (only those WRITE_LOG names)
+            Dim FILES() As String = Directory.GetFiles(Application.StartupPath, "LOG *.TXT")
             If FILES.Length <> 0 Then
                 Dim i As Integer
                 For i = 0 To (FILES.Length - 1)

@@ -223,6 +223,10 @@ Public Class dialog_LOAD
         Form1.previewSCREEN.Top = CInt(Form1.previewBG.Top + 288 - (MOVIE(c).SCREEN_HEIGHT / 2))
 
         SynthPREVIEW()
+        If _Error = True Then
+            Me.Close()
+            Exit Sub
+        End If
 
         Label1.Text = "Loading Movie..."
         Me.Refresh()

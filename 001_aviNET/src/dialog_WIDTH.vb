@@ -26,7 +26,7 @@ Public Class dialog_WIDTH
 
 
         MOVIE_OPEN_INITIAL()
-        If CRITICAL_ERROR Then Me.Close()
+        If CRITICAL_ERROR Then Me.Close() : Exit Sub
 
 
         MOVIE_GET_DIMENSIONS()

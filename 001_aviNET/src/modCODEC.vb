@@ -559,6 +559,7 @@ Module modCODEC
             REG_KEY = Registry.CurrentUser.OpenSubKey(REG_PATH_XVID, True)
 
             If Not REG_KEY Is Nothing Then
+                REG_KEY.Close()
                 Registry.CurrentUser.DeleteSubKeyTree(REG_PATH_XVID)
             End If
 
@@ -585,6 +586,7 @@ Module modCODEC
             REG_KEY = Registry.CurrentUser.OpenSubKey(REG_PATH_DIVX, True)
 
             If REG_KEY Is Nothing Then REG_KEY = Registry.CurrentUser.CreateSubKey(REG_PATH_DIVX)
+            REG_KEY.Close()
             REG_KEY = Registry.CurrentUser.CreateSubKey(REG_PATH_DIVX)
             REG_KEY.Close()
             REG_KEY = Nothing

@@ -171,9 +171,9 @@ Module modMCI
 
     Public Sub BackwardsBySeconds(ByVal Seconds As Integer)
         retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, 0, IntPtr.Zero)
-        ' Nothing clamps the target. At 2000 ms with Seconds = 3 this sends "FROM -1000", and any
+        ' The target stops at zero. At 2000 ms with Seconds = 3 this sends "FROM 0", and any
         ' error MCI returns is shown.
-        retVal = mciSendString("PLAY MOVIE FROM " & GetPositionInMS() - (1000 * Seconds), Nothing, 0, IntPtr.Zero)
+        retVal = mciSendString("PLAY MOVIE FROM " & Math.Max(0, GetPositionInMS() - (1000 * Seconds)), Nothing, 0, IntPtr.Zero)
         If retVal <> 0 Then MessageBox.Show("Routine - [BackwardsBySeconds]" & System.Environment.NewLine & System.Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End Sub
 

@@ -153,9 +153,12 @@ Module modPREVIEW
 
             'correct framerate to 23.976
             MOVIE(n).INDEX_MOVIE_TYPE = "FILM"
+            ' Stream type 2 has one extra line, as in IndexInfoCHECK.
+            Dim linefix As Integer = 0
+            If MOVIE(n).INDEX_STREAMTYPE = 2 Then linefix = 1
             ' Replace changes these lines only when they hold exactly the strings given.
-            MOVIE_INDEX_INFO_LINE(12 + (MOVIE(n).INDEX_FILECOUNT - 1)) = MOVIE_INDEX_INFO_LINE(12 + (MOVIE(n).INDEX_FILECOUNT - 1)).Replace("Field_Operation=0", "Field_Operation=1")
-            MOVIE_INDEX_INFO_LINE(13 + (MOVIE(n).INDEX_FILECOUNT - 1)) = MOVIE_INDEX_INFO_LINE(13 + (MOVIE(n).INDEX_FILECOUNT - 1)).Replace("Frame_Rate=29970 (30000/1001)", "Frame_Rate=23976 (24000/1001)")
+            MOVIE_INDEX_INFO_LINE(12 + (MOVIE(n).INDEX_FILECOUNT - 1) + linefix) = MOVIE_INDEX_INFO_LINE(12 + (MOVIE(n).INDEX_FILECOUNT - 1) + linefix).Replace("Field_Operation=0", "Field_Operation=1")
+            MOVIE_INDEX_INFO_LINE(13 + (MOVIE(n).INDEX_FILECOUNT - 1) + linefix) = MOVIE_INDEX_INFO_LINE(13 + (MOVIE(n).INDEX_FILECOUNT - 1) + linefix).Replace("Frame_Rate=29970 (30000/1001)", "Frame_Rate=23976 (24000/1001)")
 
             If System.IO.File.Exists(MOVIE(n).INPUT_FOLDER_TEMP & MOVIE(n).INPUT_FILE_D2V & ".TEMP") = True Then System.IO.File.Delete(MOVIE(n).INPUT_FOLDER_TEMP & MOVIE(n).INPUT_FILE_D2V & ".TEMP")
             Dim MOVIE_INDEX_INFO_NEW As System.IO.StreamWriter
@@ -311,10 +314,10 @@ Module modPREVIEW
             'determine if we have an IFO file for the selected VOB file
             If System.IO.Path.GetFileNameWithoutExtension(MOVIE(n).INPUT_FILE_MPG).Length > 5 Then
                 If MOVIE(n).INPUT_FILE_MPG.Substring(0, 4) = "VTS_" And System.IO.File.Exists(MOVIE(n).INPUT_FOLDER & "VTS_" & MOVIE(n).INPUT_FILE_MPG.Substring(4, 2) & "_0.IFO") Then
-                    ' The title-set IFO is renamed in the source folder to share this VOB's name,
-                    ' so it no longer exists under its VTS_xx_0 name afterwards. For
-                    ' "VTS_01_PGC_02_1.VOB", "VTS_01_0.IFO" becomes "VTS_01_PGC_02_0.IFO".
-                    System.IO.File.Move(MOVIE(n).INPUT_FOLDER & "VTS_" & MOVIE(n).INPUT_FILE_MPG.Substring(4, 2) & "_0.IFO", MOVIE(n).INPUT_FOLDER & MOVIE(n).INPUT_FILE_MPG.Substring(0, MOVIE(n).INPUT_FILE_MPG.Length - 5) & "0.IFO")
+                    ' The title-set IFO is copied in the source folder to share this VOB's name,
+                    ' so it still exists under its VTS_xx_0 name for the other VOBs. For
+                    ' "VTS_01_PGC_02_1.VOB", "VTS_01_0.IFO" is copied to "VTS_01_PGC_02_0.IFO".
+                    If Not System.IO.File.Exists(MOVIE(n).INPUT_FOLDER & MOVIE(n).INPUT_FILE_MPG.Substring(0, MOVIE(n).INPUT_FILE_MPG.Length - 5) & "0.IFO") Then System.IO.File.Copy(MOVIE(n).INPUT_FOLDER & "VTS_" & MOVIE(n).INPUT_FILE_MPG.Substring(4, 2) & "_0.IFO", MOVIE(n).INPUT_FOLDER & MOVIE(n).INPUT_FILE_MPG.Substring(0, MOVIE(n).INPUT_FILE_MPG.Length - 5) & "0.IFO")
                 End If
 
                 MOVIE(n).INPUT_FILE_IFO = MOVIE(n).INPUT_FILE_MPG.Substring(0, MOVIE(n).INPUT_FILE_MPG.Length - 5) & "0.IFO"
@@ -480,8 +483,8 @@ Module modPREVIEW
                     AVS_FILE.WriteLine("LanczosResize(" & MOVIE(n).SCREEN_WIDTH & "," & MOVIE(n).SCREEN_HEIGHT & ")")
             End Select
 
-            ' Passes the strength and half of it, so 10 gives UnFilter(10,5).
-            If MOVIE(n).FILTER_SMOOTH <> 0 Then AVS_FILE.WriteLine("UnFilter(" & MOVIE(n).FILTER_SMOOTH.ToString & "," & (MOVIE(n).FILTER_SMOOTH / 2).ToString & ")")
+            ' Passes the strength and half of it in whole numbers, so 10 gives UnFilter(10,5).
+            If MOVIE(n).FILTER_SMOOTH <> 0 Then AVS_FILE.WriteLine("UnFilter(" & MOVIE(n).FILTER_SMOOTH.ToString & "," & (MOVIE(n).FILTER_SMOOTH \ 2).ToString & ")")
             If MOVIE(n).SUBS_PRESENT Then AVS_FILE.WriteLine("VobSub(""" & MOVIE(n).INPUT_FOLDER_TEMP & "subs.idx" & """)")
             If MOVIE(n).SCREEN_CUT_HORIZONTAL <> 0 Or MOVIE(n).SCREEN_CUT_VERTICAL <> 0 Then
                 AVS_FILE.WriteLine("Subtitle(""Trim: H" & MOVIE(n).SCREEN_CUT_HORIZONTAL & " V" & MOVIE(n).SCREEN_CUT_VERTICAL & """,size=16,x=8,y=8)")

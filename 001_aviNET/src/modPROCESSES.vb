@@ -43,6 +43,7 @@ Module modPROCESSES
 
             movieFILE = Nothing
             audioFILE = Nothing
+            AZID.Dispose()
             AZID = Nothing
 
         Catch ex As System.Exception
@@ -81,6 +82,7 @@ Module modPROCESSES
             End With
 
             audioFILE = Nothing
+            OnGain.Dispose()
             OnGain = Nothing
 
         Catch ex As System.Exception
@@ -123,6 +125,7 @@ Module modPROCESSES
 
             audioFILE = Nothing
             outputFILE = Nothing
+            lameProcess.Dispose()
             lameProcess = Nothing
 
         Catch ex As System.Exception
@@ -164,6 +167,7 @@ Module modPROCESSES
 
             audioFILE = Nothing
             outputFILE = Nothing
+            lameProcess.Dispose()
             lameProcess = Nothing
 
         Catch ex As System.Exception
@@ -206,6 +210,7 @@ Module modPROCESSES
 
             audioFILE = Nothing
             outputFILE = Nothing
+            lameProcess.Dispose()
             lameProcess = Nothing
 
         Catch ex As System.Exception
@@ -260,6 +265,7 @@ Module modPROCESSES
 
             movieFILE = Nothing
             outputFILE = Nothing
+            proceWIN.Dispose()
             proceWIN = Nothing
 
         Catch ex As System.Exception
@@ -308,6 +314,7 @@ Module modPROCESSES
             audioTXT = Nothing
             videoTXT = Nothing
             outputTXT = Nothing
+            divx_mux.Dispose()
             divx_mux = Nothing
 
         Catch ex As System.Exception

@@ -59,7 +59,8 @@ Module modSCRIPTS
                         ' The .wav name must contain "bit " with the rate in thousands six
                         ' characters before it and the bit depth two before it. For example, "48K
                         ' 16bit " gives 48 and 16, written as 48000 and 16. Without "bit ",
-                        ' IndexOf returns -1, Substring throws, and the Catch reports it.
+                        ' IndexOf returns -1, Substring throws, and the Catch closes the script
+                        ' and reports it.
                         AudioFormat = Integer.Parse(MOVIE(CurrentMovie).AUDIO_FILENAME.Substring(MOVIE(CurrentMovie).AUDIO_FILENAME.IndexOf("bit ") - 6, 2))
                         AudioBit = Integer.Parse(MOVIE(CurrentMovie).AUDIO_FILENAME.Substring(MOVIE(CurrentMovie).AUDIO_FILENAME.IndexOf("bit ") - 2, 2))
                         ' The channel count is always written as 2.
@@ -109,6 +110,7 @@ Module modSCRIPTS
             SW.Close()
             SW = Nothing
         Catch ex As Exception
+            If SW IsNot Nothing Then SW.Close()
             MessageBox.Show(ex.Message, " Error [WRITEAVS - PREVIEW]", MessageBoxButtons.OK)
             _Error = True
         End Try

@@ -46,6 +46,7 @@ Module modSHUTDOWN
 
         ' Shut down the system  
         ExitWindowsEx(flg, 0)
+        CloseHandle(htok)
     End Sub
 
     ''' <summary>
@@ -84,6 +85,10 @@ Module modSHUTDOWN
     ''' </summary>
     <DllImport("user32.dll", ExactSpelling:=True, SetLastError:=True)> _
     Friend Function ExitWindowsEx(ByVal flg As Integer, ByVal rea As Integer) As Boolean
+    End Function
+
+    <DllImport("kernel32.dll", SetLastError:=True)> _
+    Friend Function CloseHandle(ByVal h As IntPtr) As Boolean
     End Function
 
 End Module

@@ -133,6 +133,7 @@ Module modSUBTITLES
                 Do While .HasExited = False
                     Thread.Sleep(25)
                     Application.DoEvents()
+                    If StopPressed Or _Error Then Exit Do
                 Loop
                 If StopPressed Or _Error Then
                     If .HasExited = False Then

@@ -405,6 +405,7 @@ Module mod_AUDIO
 
             _inputfile = Nothing
             _outputfile = Nothing
+            p1.Dispose()
             p1 = Nothing
         Catch _EXCEPTION As Exception
             GlobalErrorHandler(_EXCEPTION)
@@ -432,6 +433,7 @@ Module mod_AUDIO
             If (StopPressed = True Or _Error = True) AndAlso p2.HasExited = False Then p2.Kill()
 
             _inputfile = Nothing
+            p2.Dispose()
             p2 = Nothing
         Catch _EXCEPTION As Exception
             GlobalErrorHandler(_EXCEPTION)
@@ -464,6 +466,7 @@ Module mod_AUDIO
 
             _inputfile = Nothing
             _outputfile = Nothing
+            p3.Dispose()
             p3 = Nothing
         Catch _EXCEPTION As Exception
             GlobalErrorHandler(_EXCEPTION)
@@ -495,6 +498,7 @@ Module mod_AUDIO
 
             _inputfile = Nothing
             _outputfile = Nothing
+            p4.Dispose()
             p4 = Nothing
         Catch _EXCEPTION As Exception
             GlobalErrorHandler(_EXCEPTION)
@@ -525,6 +529,7 @@ Module mod_AUDIO
 
             _inputfile = Nothing
             _outputfile = Nothing
+            p5.Dispose()
             p5 = Nothing
         Catch _EXCEPTION As Exception
             GlobalErrorHandler(_EXCEPTION)

@@ -63,6 +63,7 @@ Module mod_AV
 
             MPG = Nothing
             OUT = Nothing
+            pSTART.Dispose()
             pSTART = Nothing
         Catch ex As Exception
             modCHECKS.GlobalErrorHandler(ex)
@@ -435,9 +436,9 @@ Module mod_AV
                 Case Is < MOVIE(c).INDEX_PICTURESIZE_X : sw.WriteLine("BicubicResize(" & MOVIE(c).SCREEN_WIDTH & "," & MOVIE(c).SCREEN_HEIGHT & ")")
                 Case Else : sw.WriteLine("LanczosResize(" & MOVIE(c).SCREEN_WIDTH & "," & MOVIE(c).SCREEN_HEIGHT & ")")
             End Select
-            ' The second value is half the first: 10 gives "UnFilter(10,5)". An odd value gives a
-            ' fraction, e.g. 5 gives 2.5, written with the current culture's decimal separator.
-            If MOVIE(c).FILTER_SMOOTH <> 0 Then sw.WriteLine("UnFilter(" & MOVIE(c).FILTER_SMOOTH.ToString & "," & (MOVIE(c).FILTER_SMOOTH / 2).ToString & ")")
+            ' The second value is half the first in whole numbers: 10 gives "UnFilter(10,5)", 5
+            ' gives "UnFilter(5,2)".
+            If MOVIE(c).FILTER_SMOOTH <> 0 Then sw.WriteLine("UnFilter(" & MOVIE(c).FILTER_SMOOTH.ToString & "," & (MOVIE(c).FILTER_SMOOTH \ 2).ToString & ")")
             ' Subtitles come last, after resizing and smoothing, so they are drawn at output size
             ' and not softened by UnFilter.
             If MOVIE(c).SUBS_PRESENT = True Then sw.WriteLine("VobSub(" & Chr(34) & MOVIE(c).INPUT_FOLDER_TEMP + "subs.idx" & Chr(34) & ")")

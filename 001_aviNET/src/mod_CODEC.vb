@@ -537,6 +537,7 @@ Module mod_CODEC
             RegKey = Registry.CurrentUser.OpenSubKey(REG_PATH_XVID, True)
 
             If RegKey IsNot Nothing Then
+                RegKey.Close()
                 Registry.CurrentUser.DeleteSubKeyTree(REG_PATH_XVID)
             End If
 
@@ -563,6 +564,7 @@ Module mod_CODEC
             If RegKey Is Nothing Then
                 RegKey = Registry.CurrentUser.CreateSubKey(REG_PATH_DIVX)
             End If
+            RegKey.Close()
 
             RegKey = Registry.CurrentUser.CreateSubKey(REG_PATH_DIVX)
 

@@ -78,6 +78,8 @@ Module mod_DVB
             .StartInfo.UseShellExecute = False
             .StartInfo.RedirectStandardOutput = True
             .Start()
+            ' The output is read before waiting, so a full pipe can't stall the tool.
+            INFO_FILE = .StandardOutput.ReadToEnd
             .WaitForExit()
             '---------------------------------------------------------------------------
             ' LOADING INFO FILE
@@ -86,7 +88,6 @@ Module mod_DVB
             DialogDVB.comboAUDIO.Items.Clear()
             tmp_Video = False
             tmp_Audio = False
-            INFO_FILE = .StandardOutput.ReadToEnd
             SPLIT1 = INFO_FILE.Split(Convert.ToChar(Keys.LineFeed))
             '---------------------------------------------------------------------------
             ' LOADING INFO FILE
@@ -119,6 +120,7 @@ Module mod_DVB
             SPLIT1 = Nothing
             SPLIT2 = Nothing
             FILE_SIMPLE = Nothing
+            BBSUMMARY.Dispose()
             BBSUMMARY = Nothing
             '---------------------------------------------------------------------------
             ' CHECK AUDIO / VIDEO PID AVAILABLE

@@ -70,6 +70,7 @@ Module mod_INDEX
 
             Input_File = Nothing
             Output_File = Nothing
+            prc.Dispose()
             prc = Nothing
 
         Catch ex As Exception

@@ -81,6 +81,10 @@ Module mod_MM
         ByVal rea As Integer) As Boolean
     End Function
 
+    <DllImport("kernel32.dll", SetLastError:=True, _
+        EntryPoint:="CloseHandle")> Friend Function CloseHandle(ByVal h As IntPtr) As Boolean
+    End Function
+
     Private Function GetMciError(ByVal ErrorCode As Integer) As String
         Dim buffer As New System.Text.StringBuilder(255)
         ' mciGetErrorString returns zero when it does not know the code, and then an empty string
@@ -127,8 +131,9 @@ Module mod_MM
         retVal = mciSendString("PLAY MOVIE", Nothing, Nothing, Nothing)
         If retVal <> 0 Then
             MessageBox.Show("Routine - [MOVIE_PLAY]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
         End If
-        ' The menu items are switched even when PLAY returned an error.
+        ' The menu items are switched only when PLAY succeeded, so a failed play can be retried.
         Form1.MenuPreview_PLAY.Enabled = False
         Form1.MenuPreview_PAUSE.Enabled = True
     End Sub
@@ -184,11 +189,13 @@ Module mod_MM
         retVal = mciSendString("WHERE MOVIE DESTINATION", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
             MessageBox.Show("Routine - [MOVIE_GET_DIMENSIONS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            ' A failed query leaves an empty reply, so the size is kept and the caller told.
+            CRITICAL_ERROR = True
+            Exit Sub
         End If
         Dim returnValue As String = buffer.ToString
         ' The reply is "left top width height", so items 2 and 3 are the size; "0 0 640 480" gives
-        ' 640 by 480. If the query failed the buffer is empty, Split gives one item and indexing
-        ' item 2 throws.
+        ' 640 by 480.
         Dim returnValueArray As String() = returnValue.Split(" "c)
         MOVIE(c).SCREEN_WIDTH = Integer.Parse(returnValueArray(2))
         MOVIE(c).SCREEN_HEIGHT = Integer.Parse(returnValueArray(3))
@@ -217,8 +224,8 @@ Module mod_MM
 
     Public Sub BackwardsBySeconds(ByVal Seconds As Integer)
         retVal = mciSendString("SET MOVIE TIME FORMAT MS", Nothing, Nothing, Nothing)
-        ' Nothing here stops at zero: position 3000 and Seconds 5 sends FROM -2000.
-        retVal = mciSendString("PLAY MOVIE FROM " & MOVIE_GET_POSITION_MS() - (1000 * Seconds), Nothing, Nothing, Nothing)
+        ' Stops at zero: position 3000 and Seconds 5 plays from 0.
+        retVal = mciSendString("PLAY MOVIE FROM " & Math.Max(0, MOVIE_GET_POSITION_MS() - (1000 * Seconds)), Nothing, Nothing, Nothing)
 
         If retVal <> 0 Then
             MessageBox.Show("Routine - [BackwardsBySeconds]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
@@ -231,9 +238,9 @@ Module mod_MM
         retVal = mciSendString("STATUS MOVIE POSITION", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
             MessageBox.Show("Routine - [MOVIE_GET_POSITION_MS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            ' When the status call fails the buffer stays empty, so the start is returned.
+            Return 0
         End If
-        ' When the status call fails the buffer stays empty, and after the message box
-        ' Integer.Parse throws a FormatException.
         Return Integer.Parse(buffer.ToString)
     End Function
 
@@ -253,6 +260,7 @@ Module mod_MM
         retVal = mciSendString("STATUS MOVIE POSITION", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
             MessageBox.Show("Routine - [GetPosistionInFrames]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return 0
         End If
         Return Integer.Parse(buffer.ToString)
     End Function
@@ -263,6 +271,8 @@ Module mod_MM
         retVal = mciSendString("STATUS MOVIE LENGTH", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
             MessageBox.Show("Routine - [MOVIE_DURATION_MS]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            CRITICAL_ERROR = True
+            Exit Sub
         End If
         ' Stored in milliseconds; 90000 is a minute and a half.
         MOVIE(c).LENGTH = Integer.Parse(buffer.ToString)
@@ -275,6 +285,8 @@ Module mod_MM
         retVal = mciSendString("STATUS MOVIE NOMINAL FRAME RATE WAIT", buffer, buffer.Capacity, Nothing)
         If retVal <> 0 Then
             MessageBox.Show("Routine - [MOVIE_FRAME_RATE]" & Environment.NewLine & Environment.NewLine & GetMciError(retVal), "MCI ERROR", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            CRITICAL_ERROR = True
+            Exit Sub
         End If
         MOVIE(c).FPS = Integer.Parse(buffer.ToString)
     End Sub
@@ -321,6 +333,7 @@ Module mod_MM
         AdjustTokenPrivileges(hdlTokenHandle, False, _
          tmpLuid, 0, IntPtr.Zero, IntPtr.Zero)
         ExitWindowsEx(flg, 0)
+        CloseHandle(hdlTokenHandle)
     End Sub
 
 End Module

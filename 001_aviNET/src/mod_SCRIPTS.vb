@@ -117,9 +117,9 @@ Module mod_SCRIPTS
         ' Without audio, the component is just the bare source clip.
         If Not MOVIE(c).AUDIO_PRESENT Then Return "MPEG2Source(""" & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).INPUT_FILE_D2V & """)"
         Dim myScript As String = "LoadPlugin(""" & Application.StartupPath & "\Filters\NicAudio.dll"")"
-        Dim [cType] As String = System.IO.Path.GetExtension(MOVIE(c).AUDIO_FILENAME)
-        ' The extension match is case-sensitive. Only these three set audio, and AudioDub below
-        ' needs it.
+        Dim [cType] As String = System.IO.Path.GetExtension(MOVIE(c).AUDIO_FILENAME).ToLower
+        ' The extension is lower-cased, so ".AC3" matches too. Only these three set audio, and
+        ' AudioDub below needs it.
         If [cType] = ".ac3" Then
             myScript &= Environment.NewLine & "audio=NicAC3Source(""" & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).AUDIO_FILENAME & """)"
         ElseIf [cType] = ".mpa" Then
@@ -185,9 +185,9 @@ Module mod_SCRIPTS
         Return myScript
     End Function
     Private Function SMOOTH_SHARP_SCRIPT() As String
-        ' Zero means off. The second UnFilter argument is half the first. Example: 20 gives
-        ' "UnFilter(20,10)".
-        If MOVIE(c).FILTER_SMOOTH Then Return "UnFilter(" & MOVIE(c).FILTER_SMOOTH.ToString & "," & (MOVIE(c).FILTER_SMOOTH / 2).ToString & ")"
+        ' Zero means off. The second UnFilter argument is half the first, in whole numbers.
+        ' Example: 20 gives "UnFilter(20,10)", 5 gives "UnFilter(5,2)".
+        If MOVIE(c).FILTER_SMOOTH Then Return "UnFilter(" & MOVIE(c).FILTER_SMOOTH.ToString & "," & (MOVIE(c).FILTER_SMOOTH \ 2).ToString & ")"
         Return String.Empty
     End Function
     Private Function SUBTITLE_SCRIPT() As String

@@ -30,10 +30,10 @@ Module mod_SUBTITLES
             'look at the DVD ripper's title_code.IFO for subtitles.
             If Path.GetFileNameWithoutExtension(MOVIE(c).INPUT_FILE_MPG).Length > 5 Then
 
-                'rename VTS_xx_0.IFO to match the name of the video file.
+                'copy VTS_xx_0.IFO to match the name of the video file.
                 If MOVIE(c).INPUT_FILE_MPG.Substring(0, 4) = "VTS_" And _
                     System.IO.File.Exists(MOVIE(c).INPUT_FOLDER + "VTS_" + MOVIE(c).INPUT_FILE_MPG.Substring(4, 2) + "_0.IFO") = True Then
-                    System.IO.File.Move(MOVIE(c).INPUT_FOLDER + "VTS_" + MOVIE(c).INPUT_FILE_MPG.Substring(4, 2) + "_0.IFO", MOVIE(c).INPUT_FOLDER & MOVIE(c).INPUT_FILE_MPG.Substring(0, MOVIE(c).INPUT_FILE_MPG.Length - 5) & "0.IFO")
+                    If Not System.IO.File.Exists(MOVIE(c).INPUT_FOLDER & MOVIE(c).INPUT_FILE_MPG.Substring(0, MOVIE(c).INPUT_FILE_MPG.Length - 5) & "0.IFO") Then System.IO.File.Copy(MOVIE(c).INPUT_FOLDER + "VTS_" + MOVIE(c).INPUT_FILE_MPG.Substring(4, 2) + "_0.IFO", MOVIE(c).INPUT_FOLDER & MOVIE(c).INPUT_FILE_MPG.Substring(0, MOVIE(c).INPUT_FILE_MPG.Length - 5) & "0.IFO")
                 End If
 
                 MOVIE(c).INPUT_FILE_IFO = MOVIE(c).INPUT_FILE_MPG.Substring(0, MOVIE(c).INPUT_FILE_MPG.Length - 5) & "0.IFO"
@@ -286,6 +286,7 @@ Module mod_SUBTITLES
             While prc.HasExited = False
                 Thread.Sleep(25)
                 Application.DoEvents()
+                If StopPressed = True Or _Error = True Then Exit While
             End While
             If StopPressed = True Or _Error = True Then
                 If prc.HasExited = False Then

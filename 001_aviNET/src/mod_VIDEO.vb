@@ -94,19 +94,19 @@ Module mod_VIDEO
                 Threading.Thread.Sleep(25) : Application.DoEvents()
             End While
             MainForm.TMprogress.Enabled = False
-            ' The progress panel stays visible between passes and is hidden only after pass 2.
+            ' The progress panel stays visible between passes and is hidden after pass 2, or here
+            ' when the run stops.
             MainForm.labelPROGRESS.Text = "Initialising Second Pass of Video Encode"
             VIDEO_THREAD = Nothing
             '-------------------------------------------------------
-            If StopPressed Or _Error Then Exit Sub
+            If StopPressed Or _Error Then MainForm.panelPROGRESS.Visible = False : Exit Sub
             '------------------------------------------------------- update fileinfo
             With MOVIE(c)
                 .DURATION_VIDEO = _dTime.Hours.ToString("0#") & ":" & _dTime.Minutes.ToString("0#") & ":" & _dTime.Seconds.ToString("0#")
             End With
             ' Rate is frames / (seconds - 1) + 1, e.g. 3000 frames over 61 s gives 3000/60 + 1 =
-            ' 51. At exactly 1 s the divisor is zero, and CInt of the infinite result throws into
-            ' the Catch below.
-            MOVIE(c).DURATION_FPS1 = CInt(MOVIE(c).FRAMES / (_dTime.TotalSeconds - 1) + 1)
+            ' 51. A pass of two seconds or less counts as one second, so the divisor is never zero.
+            MOVIE(c).DURATION_FPS1 = CInt(MOVIE(c).FRAMES / Math.Max(_dTime.TotalSeconds - 1, 1) + 1)
             '------------------------------------------------------- update output info
             MainForm.ListBox1.Items.RemoveAt(MainForm.ListBox1.Items.Count - 1)
             MainForm.ListBox1.Items.Add("VIDEO: Completed [" & MOVIE(c).DURATION_VIDEO & "] SPEED: " & MOVIE(c).DURATION_FPS1 & "FPS")
@@ -121,7 +121,7 @@ Module mod_VIDEO
                 Case "XVID" : XVID_MULTIPASS_2(MOVIE(c).ADVANCED)
                 Case "DIVX" : DIVX_MULTIPASS_2(MOVIE(c).ADVANCED)
             End Select
-            If StopPressed Or _Error Then Exit Sub
+            If StopPressed Or _Error Then MainForm.panelPROGRESS.Visible = False : Exit Sub
             '------------------------------------------------------- Start convert thread
             VIDEO_THREAD = New Threading.Thread(AddressOf ConvertVideo_THREAD)
             VIDEO_THREAD.Start()
@@ -143,7 +143,7 @@ Module mod_VIDEO
                 .DURATION_VIDEO = _dTime.Hours.ToString("0#") & ":" & _dTime.Minutes.ToString("0#") & ":" & _dTime.Seconds.ToString("0#")
             End With
             ' Same rate formula as for the first pass, using the second pass's _dTime.
-            MOVIE(c).DURATION_FPS2 = CInt(MOVIE(c).FRAMES / (_dTime.TotalSeconds - 1) + 1)
+            MOVIE(c).DURATION_FPS2 = CInt(MOVIE(c).FRAMES / Math.Max(_dTime.TotalSeconds - 1, 1) + 1)
             '------------------------------------------------------- update output info
             MainForm.ListBox1.Items.RemoveAt(MainForm.ListBox1.Items.Count - 1)
             MainForm.ListBox1.Items.Add("VIDEO: Completed [" & MOVIE(c).DURATION_VIDEO & "] SPEED: " & MOVIE(c).DURATION_FPS2 & "FPS")
@@ -201,6 +201,7 @@ Module mod_VIDEO
                 If cAVS2AVI.HasExited = False Then cAVS2AVI.Kill()
             End If
             '------------------------------------------------------- release
+            cAVS2AVI.Dispose()
             sFILE = Nothing : dFILE = Nothing : cAVS2AVI = Nothing
         Catch ex As Exception
             GlobalErrorHandler(ex)
@@ -286,6 +287,7 @@ Module mod_VIDEO
                 If cDivX.HasExited = False Then cDivX.Kill()
             End If
             '------------------------------------------------------- release
+            cDivX.Dispose()
             AudioArg = Nothing : VideoArg = Nothing : OutputArg = Nothing : cDivX = Nothing
         Catch ex As Exception
             GlobalErrorHandler(ex)

@@ -14,9 +14,9 @@ Module mod__AUDIO
 
         Try
 
-            ' The extension match is case-sensitive. ".AC3" or any other extension matches no
+            ' The extension is lower-cased, so ".AC3" converts too. Any other extension matches no
             ' case, so nothing is converted and no error is raised.
-            Select Case Path.GetExtension(MOVIE(c).AUDIO_FILENAME)
+            Select Case Path.GetExtension(MOVIE(c).AUDIO_FILENAME).ToLower
 
                 Case ".ac3"
                     Call inputAC3()
@@ -41,11 +41,11 @@ Module mod__AUDIO
     Private Sub inputAC3()
         Try
 
-            ' The delay comes from the file name, which must hold " DELAY " followed by the value.
+            ' The delay comes from the file name, which holds " DELAY " followed by the value.
             ' For example, "track DELAY -120ms" leaves "-120". The +7 skips the seven characters
-            ' of " DELAY ".
+            ' of " DELAY ". A name without it has no delay.
             MOVIE(c).AUDIO_DELAY = Path.GetFileNameWithoutExtension(MOVIE(c).AUDIO_FILENAME)
-            MOVIE(c).AUDIO_DELAY = MOVIE(c).AUDIO_DELAY.Substring(MOVIE(c).AUDIO_DELAY.IndexOf(" DELAY ") + 7)
+            MOVIE(c).AUDIO_DELAY = If(MOVIE(c).AUDIO_DELAY.Contains(" DELAY "), MOVIE(c).AUDIO_DELAY.Substring(MOVIE(c).AUDIO_DELAY.IndexOf(" DELAY ") + 7), "0")
             MOVIE(c).AUDIO_DELAY = MOVIE(c).AUDIO_DELAY.Replace("ms", String.Empty)
 
             ' The stop and error flags are checked before any temp file is deleted.
@@ -148,7 +148,7 @@ Module mod__AUDIO
 
             MOVIE(c).AUDIO_DELAY = Path.GetFileNameWithoutExtension(MOVIE(c).AUDIO_FILENAME)
             ' This parses the delay from the file name the same way as for AC3.
-            MOVIE(c).AUDIO_DELAY = MOVIE(c).AUDIO_DELAY.Substring(MOVIE(c).AUDIO_DELAY.IndexOf(" DELAY ") + 7)
+            MOVIE(c).AUDIO_DELAY = If(MOVIE(c).AUDIO_DELAY.Contains(" DELAY "), MOVIE(c).AUDIO_DELAY.Substring(MOVIE(c).AUDIO_DELAY.IndexOf(" DELAY ") + 7), "0")
             MOVIE(c).AUDIO_DELAY = MOVIE(c).AUDIO_DELAY.Replace("ms", String.Empty)
             If StopPressed Or _Error Then Exit Sub
 

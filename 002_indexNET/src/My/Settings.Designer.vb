@@ -42,9 +42,11 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("System.Environment.GetFolderPath(Environment.SpecialFolder.Personal)")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
         Public Property INPUT_FOLDER() As String
             Get
+                ' A setting can't hold an expression: an empty folder is the documents folder.
+                If CType(Me("INPUT_FOLDER"),String) = "" Then Return Global.System.Environment.GetFolderPath(Global.System.Environment.SpecialFolder.Personal)
                 Return CType(Me("INPUT_FOLDER"),String)
             End Get
             Set
