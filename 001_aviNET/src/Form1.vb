@@ -188,6 +188,10 @@ Partial Public Class Form1
     Dim regexpass22PROGRESS As Regex = New Regex("^PROGRESS")
 #End Region
 
+#Region "Form"
+
+#End Region
+
 #Region "MencoderMUX"
     'MUX
 #End Region
