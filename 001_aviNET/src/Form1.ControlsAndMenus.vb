@@ -231,10 +231,10 @@ Partial Public Class Form1
         TLP_DISPLAY.Visible = True
 
         ' MOVIE(c) is the slot after the queued jobs, which holds the movie being previewed. The
-        ' deinterlace message is shown only when DEINTMESSAGE is 2 or 3. For any other value with
+        ' deinterlace message is shown only for MOSTLYFILM or MOSTLYNTSC. For any other value with
         ' deinterlacing on, the label keeps whatever visibility it already had.
         If MOVIE(c).FILTER_DEINTERLACE Then
-            If DEINTMESSAGE = 2 Or DEINTMESSAGE = 3 Then
+            If DEINTMESSAGE = DEINT.MOSTLYFILM Or DEINTMESSAGE = DEINT.MOSTLYNTSC Then
                 labelDEINTMESSAGE.Visible = True
             End If
         Else

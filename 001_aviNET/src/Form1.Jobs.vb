@@ -100,7 +100,7 @@ Partial Public Class Form1
             If Directory.Exists(PROGRAM_DATA) = False Then Directory.CreateDirectory(PROGRAM_DATA)
 
             'dont continue if the jobs file does not exist
-            If File.Exists(PROGRAM_DATA + "\avi.NET.joblist") = False Then
+            If File.Exists(PROGRAM_DATA + JOBS_LIST) = False Then
                 dialog_INFO.Label1.Text = "No jobs list exists so can not load any jobs..."
                 dialog_INFO.Label2.Text = "Please save required jobs first."
                 dialog_INFO.ShowDialog()
@@ -108,7 +108,7 @@ Partial Public Class Form1
             End If
 
             'open job data file
-            binr = File.OpenText(PROGRAM_DATA + "\avi.NET.joblist")
+            binr = File.OpenText(PROGRAM_DATA + JOBS_LIST)
 
             'read no important lines
             binr.ReadLine()
@@ -247,10 +247,10 @@ Partial Public Class Form1
             If Directory.Exists(PROGRAM_DATA) = False Then Directory.CreateDirectory(PROGRAM_DATA)
 
             'if jobs file exists and has items already ask to overwrite
-            If File.Exists(PROGRAM_DATA + "\avi.NET.joblist") = True Then
+            If File.Exists(PROGRAM_DATA + JOBS_LIST) = True Then
 
                 'open jobs file
-                bint = File.OpenText(PROGRAM_DATA + "\avi.NET.joblist")
+                bint = File.OpenText(PROGRAM_DATA + JOBS_LIST)
 
                 'read no important lines
                 bint.ReadLine()
@@ -280,10 +280,10 @@ Partial Public Class Form1
             End If
 
             'erase any existing list
-            If File.Exists(PROGRAM_DATA + "\avi.NET.joblist") = True Then File.Delete(PROGRAM_DATA + "\avi.NET.joblist")
+            If File.Exists(PROGRAM_DATA + JOBS_LIST) = True Then File.Delete(PROGRAM_DATA + JOBS_LIST)
 
             'open file for writing
-            bins = File.CreateText(PROGRAM_DATA + "\avi.NET.joblist")
+            bins = File.CreateText(PROGRAM_DATA + JOBS_LIST)
 
             'write header and version
             bins.WriteLine("avi.NET SAVED JOB LIST [DO NOT EDIT DIRECTLY!]")
@@ -407,7 +407,7 @@ Partial Public Class Form1
     Private Sub textSIZE_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles textSIZE.KeyPress
 
         'if key pressed is not a number or a return then ignore all input, then allow backspace
-        If e.KeyChar.GetHashCode = 851981 Then e.Handled = True
+        If e.KeyChar = Convert.ToChar(Keys.Return) Then e.Handled = True
         If Not Char.IsNumber(e.KeyChar) And Not Char.IsControl(e.KeyChar) Then e.Handled = True
 
         'highight record as something was changed in the fields
@@ -517,7 +517,7 @@ Partial Public Class Form1
     Private Sub textBITRATE_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles textBITRATE.KeyPress
 
         'if key pressed is not a number or a return then ignore all input, then allow backspace
-        If e.KeyChar.GetHashCode = 851981 Then e.Handled = True
+        If e.KeyChar = Convert.ToChar(Keys.Return) Then e.Handled = True
         If Not Char.IsNumber(e.KeyChar) And Not Char.IsControl(e.KeyChar) Then e.Handled = True
 
         'highight record as something was changed in the fields

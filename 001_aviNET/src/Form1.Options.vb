@@ -469,8 +469,8 @@ Partial Public Class Form1
         Else
             UpdatePreview()
 
-            ' The message is shown only when deinterlacing is on and DEINTMESSAGE is 2 or 3.
-            If MOVIE(c).FILTER_DEINTERLACE = True AndAlso (DEINTMESSAGE = 2 Or DEINTMESSAGE = 3) Then labelDEINTMESSAGE.Visible = True
+            ' The message is shown only when deinterlacing is on with the MOSTLYFILM or MOSTLYNTSC method.
+            If MOVIE(c).FILTER_DEINTERLACE = True AndAlso (DEINTMESSAGE = DEINT.MOSTLYFILM Or DEINTMESSAGE = DEINT.MOSTLYNTSC) Then labelDEINTMESSAGE.Visible = True
 
         End If
     End Sub

@@ -9,7 +9,7 @@ Public Class dialog_ABOUT
         Me.Top = Form1.Top + 9 + 288.0 - Me.Height / 2 + 16
         Label1.Text = "Product: " & "   " & Application.ProductName & " v" & Application.ProductVersion
         ' Fixed text, not read from the assembly like the version above.
-        Label2.Text = "Released: " & " " & "22nd August 2010"
+        Label2.Text = "Released: " & " " & RELEASE_DATE
     End Sub
     Private Sub picDONATE_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picDONATE.MouseDown
         ' Pressed look: MouseDown nudges the image 1 px left and down, and MouseUp moves it back.

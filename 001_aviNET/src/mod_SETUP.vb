@@ -105,7 +105,7 @@ Module mod_SETUP
     ''' <summary>
     ''' Indices run 0 to 31, giving 32 slots to match MAXIMUM_INPUT_FILES.
     ''' </summary>
-    Public MOVIE(31) As CURRENT_FILE ' contains all file specific data
+    Public MOVIE(MAXIMUM_INPUT_FILES - 1) As CURRENT_FILE ' contains all file specific data
     Public MovieLoaded As Boolean
     Public CRITICAL_STOP As Boolean
     Public CRITICAL_ERROR As Boolean
