@@ -368,22 +368,22 @@ Partial Public Class Form1
         Else 'NOT IN THE VIDEO HEAP [UI THREADS]
 
             'EXTRACT TIME ELAPSED
-            Dim yop() As String = outLine.Data.Split("|"c)
+            Dim arr() As String = outLine.Data.Split("|"c)
             ' Takes the text between "(" and "%" in the part before the first "|". For example,
             ' "1200/5000 (24%)| 0:01" gives "24". The "(" must come before the "%" in that part,
             ' or Substring throws.
-            labelPROGRESS.Text = "Compressing and encoding audio file: " & yop(0).Trim.Substring(yop(0).Trim.IndexOf("(") + 1, yop(0).Trim.IndexOf("%") - (yop(0).Trim.IndexOf("(") + 1)) & "%"
-            Erase yop
+            labelPROGRESS.Text = "Compressing and encoding audio file: " & arr(0).Trim.Substring(arr(0).Trim.IndexOf("(") + 1, arr(0).Trim.IndexOf("%") - (arr(0).Trim.IndexOf("(") + 1)) & "%"
+            Erase arr
 
         End If
 
     End Sub
     Private Sub lameText(ByVal consoleTEXT As String)
 
-        Dim yop() As String = consoleTEXT.Split("|"c)
+        Dim arr() As String = consoleTEXT.Split("|"c)
         ' Same parsing as lameHandler; keep the two in step.
-        labelPROGRESS.Text = "Compressing and encoding audio file: " & yop(0).Trim.Substring(yop(0).Trim.IndexOf("(") + 1, yop(0).Trim.IndexOf("%") - (yop(0).Trim.IndexOf("(") + 1)) & "%"
-        Erase yop
+        labelPROGRESS.Text = "Compressing and encoding audio file: " & arr(0).Trim.Substring(arr(0).Trim.IndexOf("(") + 1, arr(0).Trim.IndexOf("%") - (arr(0).Trim.IndexOf("(") + 1)) & "%"
+        Erase arr
 
     End Sub
 
@@ -405,10 +405,10 @@ Partial Public Class Form1
         Else 'NOT IN THE VIDEO HEAP [UI THREADS]
 
             'EXTRACT TIME ELAPSED
-            Dim yop() As String = outLine.Data.Split("|"c)
+            Dim arr() As String = outLine.Data.Split("|"c)
             ' Same parsing as lameHandler; keep in step.
-            labelPROGRESS.Text = "Compressing and encoding audio file: " & yop(0).Trim.Substring(yop(0).Trim.IndexOf("(") + 1, yop(0).Trim.IndexOf("%") - (yop(0).Trim.IndexOf("(") + 1)) & "%"
-            Erase yop
+            labelPROGRESS.Text = "Compressing and encoding audio file: " & arr(0).Trim.Substring(arr(0).Trim.IndexOf("(") + 1, arr(0).Trim.IndexOf("%") - (arr(0).Trim.IndexOf("(") + 1)) & "%"
+            Erase arr
 
         End If
 
@@ -416,9 +416,9 @@ Partial Public Class Form1
     Private Sub lame2Text(ByVal consoleTEXT As String)
 
         'EXTRACT TIME ELAPSED
-        Dim yop() As String = consoleTEXT.Split("|"c)
-        labelPROGRESS.Text = "Compressing and encoding audio file: " & yop(0).Trim.Substring(yop(0).Trim.IndexOf("(") + 1, yop(0).Trim.IndexOf("%") - (yop(0).Trim.IndexOf("(") + 1)) & "%"
-        Erase yop
+        Dim arr() As String = consoleTEXT.Split("|"c)
+        labelPROGRESS.Text = "Compressing and encoding audio file: " & arr(0).Trim.Substring(arr(0).Trim.IndexOf("(") + 1, arr(0).Trim.IndexOf("%") - (arr(0).Trim.IndexOf("(") + 1)) & "%"
+        Erase arr
 
     End Sub
 
@@ -440,10 +440,10 @@ Partial Public Class Form1
         Else 'NOT IN THE VIDEO HEAP [UI THREADS]
 
             'EXTRACT TIME ELAPSED
-            Dim yop() As String = outLine.Data.Split("|"c)
+            Dim arr() As String = outLine.Data.Split("|"c)
             ' Same parsing as lameHandler; keep in step.
-            labelPROGRESS.Text = "Compressing and encoding audio file: " & yop(0).Trim.Substring(yop(0).Trim.IndexOf("(") + 1, yop(0).Trim.IndexOf("%") - (yop(0).Trim.IndexOf("(") + 1)) & "%"
-            Erase yop
+            labelPROGRESS.Text = "Compressing and encoding audio file: " & arr(0).Trim.Substring(arr(0).Trim.IndexOf("(") + 1, arr(0).Trim.IndexOf("%") - (arr(0).Trim.IndexOf("(") + 1)) & "%"
+            Erase arr
 
         End If
 
@@ -451,9 +451,9 @@ Partial Public Class Form1
     Private Sub lame3Text(ByVal consoleTEXT As String)
 
         'EXTRACT TIME ELAPSED
-        Dim yop() As String = consoleTEXT.Split("|"c)
-        labelPROGRESS.Text = "Compressing and encoding audio file: " & yop(0).Trim.Substring(yop(0).Trim.IndexOf("(") + 1, yop(0).Trim.IndexOf("%") - (yop(0).Trim.IndexOf("(") + 1)) & "%"
-        Erase yop
+        Dim arr() As String = consoleTEXT.Split("|"c)
+        labelPROGRESS.Text = "Compressing and encoding audio file: " & arr(0).Trim.Substring(arr(0).Trim.IndexOf("(") + 1, arr(0).Trim.IndexOf("%") - (arr(0).Trim.IndexOf("(") + 1)) & "%"
+        Erase arr
 
     End Sub
 

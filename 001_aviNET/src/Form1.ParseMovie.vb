@@ -251,15 +251,15 @@ Partial Public Class Form1
         outfile.WriteLine(MOVIE(c).INPUT_FOLDER_TEMP & "subs") ' temp folder & SUB/IDX file name
 
         ' dvd title (extract the title-set number from file name)
-        Dim vts_short As New System.Text.RegularExpressions.Regex("^VTS_\d\d_PGC_\d\d_0.IFO$") ' VobSub limitation: can't index from files like VTS_01_PGC_01_0.IFO
+        Dim vts_full As New System.Text.RegularExpressions.Regex("^VTS_\d\d_PGC_\d\d_0.IFO$") ' VobSub limitation: can't index from files like VTS_01_PGC_01_0.IFO
         Dim DVDtitle As Integer = 1
-        If vts_short.IsMatch(MOVIE(c).INPUT_FILE_IFO) Then
+        If vts_full.IsMatch(MOVIE(c).INPUT_FILE_IFO) Then
             ' Characters 11-12 are the two digits after "PGC_". Example: "VTS_01_PGC_03_0.IFO"
             ' gives 3. Any other name keeps 1.
             DVDtitle = Integer.Parse(MOVIE(c).INPUT_FILE_IFO.Substring(11, 2))
         End If
         outfile.WriteLine(DVDtitle)
-        vts_short = Nothing
+        vts_full = Nothing
         DVDtitle = Nothing
 
         outfile.WriteLine(1) ' file index
@@ -716,16 +716,16 @@ Partial Public Class Form1
 
         Dim n As Integer
 
-        Dim deleteZZfiles() As String = Directory.GetFiles(MOVIE(c).INPUT_FOLDER_TEMP)
-        If deleteZZfiles.Length <> 0 Then
-            For n = 0 To deleteZZfiles.Length - 1
-                If File.Exists(deleteZZfiles(n)) Then
-                    File.Delete(deleteZZfiles(n))
+        Dim deleteFILES() As String = Directory.GetFiles(MOVIE(c).INPUT_FOLDER_TEMP)
+        If deleteFILES.Length <> 0 Then
+            For n = 0 To deleteFILES.Length - 1
+                If File.Exists(deleteFILES(n)) Then
+                    File.Delete(deleteFILES(n))
                 End If
                 Application.DoEvents()
                 ' A file that is still present gets one 500 ms wait. There is no second delete
                 ' attempt.
-                If File.Exists(deleteZZfiles(n)) Then
+                If File.Exists(deleteFILES(n)) Then
                     Thread.Sleep(500)
                     Application.DoEvents()
                 End If
@@ -735,7 +735,7 @@ Partial Public Class Form1
         If Directory.GetFiles(MOVIE(c).INPUT_FOLDER_TEMP).Length = 0 Then
             Directory.Delete(MOVIE(c).INPUT_FOLDER_TEMP)
         End If
-        deleteZZfiles = Nothing
+        deleteFILES = Nothing
 
     End Sub
 

@@ -75,7 +75,7 @@ Partial Public Class Form1
 #Region " SIZE ESTIMATION AND CALCULATION "
 
     Private Sub EstimateSize()
-        Dim AudioKilobytes As Long
+        Dim AudioMegabytes As Long
         Dim FrameKilobytes As Single
         Dim FrameBytes As Single
         Dim BitsPerPixel As Single
@@ -92,14 +92,14 @@ Partial Public Class Form1
         ' Audio is constant bitrate so
         ' can add it's component at this point 
         ' 128 kilobits per second = 16000 bytes per second 
-        AudioKilobytes = CType(128000 * (MOVIE(c).LENGTH / 1000) / 8 / 1024 / 1024, Long)
+        AudioMegabytes = CType(128000 * (MOVIE(c).LENGTH / 1000) / 8 / 1024 / 1024, Long)
         ' The audio term is already in megabytes: 128000 bits/s * 3600 s / 8 / 1024 / 1024 rounds
         ' to 55, so it adds straight onto the video size.
-        If Not MOVIE(c).AUDIO_PRESENT Then AudioKilobytes = 0
+        If Not MOVIE(c).AUDIO_PRESENT Then AudioMegabytes = 0
 
         ' Continuing the example for 3600 seconds: 2025 * 3600 / 1024 / 8 = 889.9, plus 55 for
         ' audio gives 945 MB.
-        SizeMegabytes = CType(FrameKilobytes * (MOVIE(c).LENGTH / 1000) / 1024 / 8 + AudioKilobytes, Integer)
+        SizeMegabytes = CType(FrameKilobytes * (MOVIE(c).LENGTH / 1000) / 1024 / 8 + AudioMegabytes, Integer)
 
         ' Held to 1 to 2040 MB before EstimateSetSize snaps it to a preset.
         Select Case SizeMegabytes
@@ -124,7 +124,7 @@ Partial Public Class Form1
         BitsPerPixel = 0
         FrameBytes = 0
         FrameKilobytes = 0
-        AudioKilobytes = 0
+        AudioMegabytes = 0
         SizeMegabytes = 0
 
     End Sub
@@ -319,15 +319,15 @@ Partial Public Class Form1
 
         ' calculate quality factor
         Dim WIDTH_HEIGHT As Integer = (MOVIE(c).SCREEN_WIDTH * MOVIE(c).SCREEN_HEIGHT)
-        Dim BitsPerPixel As Single
+        Dim BitsPerFrame As Single
         Dim DAR As Single
         Dim TV As String
 
         ' Bitrate in kbit/s over frames per second, times 1000, gives bits per frame: 1950 at
         ' 25000 gives 78000.
-        BitsPerPixel = CType(Integer.Parse(MOVIE(c).VIDEO_BITRATE) / (MOVIE(c).FPS / 1000) * 1000, Single)
+        BitsPerFrame = CType(Integer.Parse(MOVIE(c).VIDEO_BITRATE) / (MOVIE(c).FPS / 1000) * 1000, Single)
         ' Bits per pixel: 78000 / 414720 = 0.19 at 720x576.
-        MOVIE(c).QUALITY_FACTOR = (BitsPerPixel / WIDTH_HEIGHT).ToString("0.#0").Replace(",", ".")
+        MOVIE(c).QUALITY_FACTOR = (BitsPerFrame / WIDTH_HEIGHT).ToString("0.#0").Replace(",", ".")
 
         ' calculate DISPLAY ASPECT RATIO
         DAR = CType(MOVIE(c).SCREEN_WIDTH / MOVIE(c).SCREEN_HEIGHT, Single)

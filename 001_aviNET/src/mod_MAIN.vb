@@ -30,11 +30,11 @@ Module mod_MAIN
 
         ' A drive letter, or the root folder on a system without drive letters; UNC network paths
         ' have neither and go straight to the refusal.
-        Dim bKILL As New System.Text.RegularExpressions.Regex("^([a-z]:|/(?!/))")
+        Dim DRIVE_PATTERN As New System.Text.RegularExpressions.Regex("^([a-z]:|/(?!/))")
 
-        If (bKILL.IsMatch(Drive.ToLower)) Then
+        If (DRIVE_PATTERN.IsMatch(Drive.ToLower)) Then
 
-            bKILL = Nothing
+            DRIVE_PATTERN = Nothing
             Dim THIS_DRIVE As New System.IO.DriveInfo(System.IO.Path.GetPathRoot(Drive))
 
             ' Removable, optical, network and RAM drives all fall through to the refusal.
@@ -46,7 +46,7 @@ Module mod_MAIN
 
         End If
 
-        bKILL = Nothing
+        DRIVE_PATTERN = Nothing
 
         dialog_INFO.Label1.Text = "Using CD/DVD/NETWORK files directly is not permitted..."
         dialog_INFO.Label2.Text = "Please select from one of your hard drives."

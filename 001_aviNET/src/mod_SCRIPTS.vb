@@ -117,14 +117,14 @@ Module mod_SCRIPTS
         ' Without audio, the component is just the bare source clip.
         If Not MOVIE(c).AUDIO_PRESENT Then Return "MPEG2Source(""" & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).INPUT_FILE_D2V & """)"
         Dim myScript As String = "LoadPlugin(""" & Application.StartupPath & "\Filters\NicAudio.dll"")"
-        Dim [cType] As String = System.IO.Path.GetExtension(MOVIE(c).AUDIO_FILENAME).ToLower
+        Dim audioExtension As String = System.IO.Path.GetExtension(MOVIE(c).AUDIO_FILENAME).ToLower
         ' The extension is lower-cased, so ".AC3" matches too. Only these three set audio, and
         ' AudioDub below needs it.
-        If [cType] = ".ac3" Then
+        If audioExtension = ".ac3" Then
             myScript &= Environment.NewLine & "audio=NicAC3Source(""" & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).AUDIO_FILENAME & """)"
-        ElseIf [cType] = ".mpa" Then
+        ElseIf audioExtension = ".mpa" Then
             myScript &= Environment.NewLine & "audio=NicMPG123Source(""" & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).AUDIO_FILENAME & """)"
-        ElseIf [cType] = ".wav" Then
+        ElseIf audioExtension = ".wav" Then
             myScript &= Environment.NewLine & "audio=WAVSource(""" & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).AUDIO_FILENAME & """)"
         End If
         myScript &= Environment.NewLine & "video=MPEG2Source(""" & MOVIE(c).INPUT_FOLDER_TEMP & MOVIE(c).INPUT_FILE_D2V & """)" & _
