@@ -12,9 +12,6 @@ Partial Public Class Form1
     'ADDITIONAL METHOD FOR DISPLAYING MOVIE AND ENCODING INFORMATION
     Private Sub DISPLAY_MOVIE_INFO()
 
-        'AC3 AUDIO OPTION ENABLED FOR CORRECT AC3 DISPLAY SETTING
-        Dim AC3_on As Boolean = True
-
         'START CONTINUOUS TIMING FOR PROJECT
         CURRENT_TIME = DateTime.Now
 
@@ -96,8 +93,7 @@ Partial Public Class Form1
             Select Case MOVIE(c).AUDIO_AC3
                 Case False
                     ListBox1.Items.Add("       Audio MP3 (" & MOVIE(c).AUDIO_BITRATE & "Kbps)")
-                ' AC3_on is always True, so this case matches AUDIO_AC3 = True.
-                Case AC3_on
+                Case True
                     ListBox1.Items.Add("       Audio AC3 (" & MOVIE(c).AUDIO_BITRATE & "Kbps)")
             End Select
         Else
@@ -327,7 +323,7 @@ Partial Public Class Form1
         'CHANGE BUTTON FROM GO TO STOP ICON
         bSTART.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
         ' The button switches to STOP once a worker has been started for .mpa, .wav or AC3-to-WAV.
-        bSTART.BackgroundImage = My.Resources.Resources.BGred
+        bSTART.BackgroundImage = My.Resources.BGred
         bSTART.ForeColor = System.Drawing.Color.White
         bSTART.Text = "STOP!"
         bSTART.Enabled = True
@@ -494,7 +490,7 @@ Partial Public Class Form1
 
         'CHANGE BUTTON FROM GO TO STOP ICON
         bSTART.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
-        bSTART.BackgroundImage = My.Resources.Resources.BGred
+        bSTART.BackgroundImage = My.Resources.BGred
         bSTART.ForeColor = System.Drawing.Color.White
         bSTART.Text = "STOP!"
         bSTART.Enabled = True
@@ -604,7 +600,7 @@ Partial Public Class Form1
 
         'CHANGE BUTTON FROM GO TO STOP ICON
         bSTART.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Stretch
-        bSTART.BackgroundImage = My.Resources.Resources.BGred
+        bSTART.BackgroundImage = My.Resources.BGred
         bSTART.ForeColor = System.Drawing.Color.White
         bSTART.Text = "STOP!"
         bSTART.Enabled = True

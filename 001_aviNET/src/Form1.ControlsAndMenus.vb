@@ -264,10 +264,9 @@ Partial Public Class Form1
         MenuPreview_PAUSE.Enabled = True
         MenuPreview_ADVANCED.Enabled = True
 
-        Dim ratio As String = MOVIE(c).INDEX_ASPECTRATIO
         ' Only an exact "16:9" offers the 4:3 option. Any other value, including an empty one,
         ' offers forcing to 16:9.
-        Select Case ratio
+        Select Case MOVIE(c).INDEX_ASPECTRATIO
             Case "16:9"
                 MenuPreview_RATIO.Text = "Force 16:9 input to 4:3"
             Case Else
@@ -497,10 +496,9 @@ Partial Public Class Form1
                   MOVIE(listBATCH.SelectedIndex).VIDEO_FOURCC
             tempSTRING = tempSTRING + Environment.NewLine
 
-            Dim mode As String = MOVIE(listBATCH.SelectedIndex).CONVERSION_MODE
             ' An unrecognised mode adds no line of its own, only the line break below. The QUANT
             ' line has no closing bracket.
-            Select Case mode
+            Select Case MOVIE(listBATCH.SelectedIndex).CONVERSION_MODE
                 Case "SIZE"
                     tempSTRING = tempSTRING + "Size: " + _
                           MOVIE(listBATCH.SelectedIndex).VIDEO_SIZE.ToString + _
@@ -629,8 +627,7 @@ Partial Public Class Form1
     Private Sub MenuBatch_Opening(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MenuBatch.Opening
         ' Disables the batch menu whenever nothing is selected, whatever the job count enabled it
         ' to.
-        Dim selectedItem As Integer = listBATCH.SelectedItems.Count
-        If selectedItem = 0 Then
+        If listBATCH.SelectedItems.Count = 0 Then
             MenuBatch.Enabled = False
         Else
             MenuBatch.Enabled = True

@@ -66,8 +66,8 @@ Partial Public Class Form1
         previewSCREEN.Height = MOVIE(c).SCREEN_HEIGHT
 
         ' SCREEN LOCATION
-        previewSCREEN.Left = CInt(previewBG.Left + 360 - (MOVIE(c).SCREEN_WIDTH / 2))
-        previewSCREEN.Top = CInt(previewBG.Top + 288 - (MOVIE(c).SCREEN_HEIGHT / 2))
+        previewSCREEN.Left = previewBG.Left + 360 - (MOVIE(c).SCREEN_WIDTH / 2)
+        previewSCREEN.Top = previewBG.Top + 288 - (MOVIE(c).SCREEN_HEIGHT / 2)
 
     End Sub
 
@@ -87,19 +87,19 @@ Partial Public Class Form1
         FrameBytes = BitsPerPixel * Resolution
         ' FPS holds frames per second times 1000, so FPS / 1000 is the real rate. Example at
         ' 720x576 and 25000: 414720 pixels * 0.2 = 82944, * 25 / 1024 = 2025.
-        FrameKilobytes = CType(FrameBytes * (MOVIE(c).FPS / 1000) / 1024, Single)
+        FrameKilobytes = FrameBytes * (MOVIE(c).FPS / 1000) / 1024
 
         ' Audio is constant bitrate so
         ' can add it's component at this point 
         ' 128 kilobits per second = 16000 bytes per second 
-        AudioMegabytes = CType(128000 * (MOVIE(c).LENGTH / 1000) / 8 / 1024 / 1024, Long)
+        AudioMegabytes = 128000 * (MOVIE(c).LENGTH / 1000) / 8 / 1024 / 1024
         ' The audio term is already in megabytes: 128000 bits/s * 3600 s / 8 / 1024 / 1024 rounds
         ' to 55, so it adds straight onto the video size.
         If Not MOVIE(c).AUDIO_PRESENT Then AudioMegabytes = 0
 
         ' Continuing the example for 3600 seconds: 2025 * 3600 / 1024 / 8 = 889.9, plus 55 for
         ' audio gives 945 MB.
-        SizeMegabytes = CType(FrameKilobytes * (MOVIE(c).LENGTH / 1000) / 1024 / 8 + AudioMegabytes, Integer)
+        SizeMegabytes = FrameKilobytes * (MOVIE(c).LENGTH / 1000) / 1024 / 8 + AudioMegabytes
 
         ' Held to 1 to 2040 MB before EstimateSetSize snaps it to a preset.
         Select Case SizeMegabytes
@@ -141,16 +141,16 @@ Partial Public Class Form1
         Dim MovieLengthSeconds As Long
 
         ' calculate total bit-rate
-        TotalBits = CType(Long.Parse(textSIZE.Text) * 1024 ^ 2 * 8, Long)
+        TotalBits = Long.Parse(textSIZE.Text) * 1024 ^ 2 * 8
         ' LENGTH is in milliseconds. A length under 500 ms rounds to 0 seconds and is counted as
         ' one, so the division below stays finite.
         MovieLengthSeconds = Math.Max(CType(MOVIE(c).LENGTH / 1000, Long), 1)
 
         ' calculate audio bitrate
-        AudioBitrateBits = CType(MOVIE(c).AUDIO_BITRATE * 1000 * MovieLengthSeconds, Long)
+        AudioBitrateBits = MOVIE(c).AUDIO_BITRATE * 1000 * MovieLengthSeconds
         ' 192 bits per frame are taken off along with the audio and dropped with it when there is
         ' no audio track.
-        ExtraBits = CType(192 * MOVIE(c).FRAMES, Long)
+        ExtraBits = 192 * MOVIE(c).FRAMES
 
         ' no audio = no bitrate
         If Not MOVIE(c).AUDIO_PRESENT Then
@@ -159,13 +159,13 @@ Partial Public Class Form1
         End If
 
         ' calculate video bitrate from total-bitrate - extra - audio
-        VideoBits = CType(192 * MOVIE(c).FRAMES, Long)
+        VideoBits = 192 * MOVIE(c).FRAMES
         ' The second 192 bits per frame is deducted for every codec except XVID.
         If MOVIE(c).VIDEO_FOURCC = "XVID" Then VideoBits = 0
         ' Example with 3600 s, 128 kbit/s audio and 90000 frames, not XVID: (7,516,192,768 -
         ' 460,800,000 - 17,280,000 - 17,280,000) / 3600 = 1,950,231 bits/s, so 1950 kbit/s after
         ' the integer division below.
-        VideoBitrate = CType((TotalBits - AudioBitrateBits - ExtraBits - VideoBits) / MovieLengthSeconds, Long)
+        VideoBitrate = (TotalBits - AudioBitrateBits - ExtraBits - VideoBits) / MovieLengthSeconds
         VideoBitrate \= 1000
 
         ' Kept within 128 to 5120 kbit/s; VIDEO_BITRATE is read back from the box text.
@@ -305,17 +305,17 @@ Partial Public Class Form1
         Dim CURRENT_HOURS As Integer, CURRENT_MINUTES As Integer, CURRENT_SECONDS As Integer
         Dim CONTROL_TIME As Integer
 
-        CONTROL_TIME = CInt(MOVIE_GET_POSITION_MS() \ 1000)
-        CURRENT_HOURS = CInt(CONTROL_TIME \ 3600)
+        CONTROL_TIME = MOVIE_GET_POSITION_MS() \ 1000
+        CURRENT_HOURS = CONTROL_TIME \ 3600
         ' \ binds tighter than Mod, so this is (seconds \ 60) Mod 60. 3725 s shows as 1:02:05;
         ' hours are not wrapped.
-        CURRENT_MINUTES = CInt(CONTROL_TIME \ 60 Mod 60)
-        CURRENT_SECONDS = CInt(CONTROL_TIME Mod 60)
+        CURRENT_MINUTES = CONTROL_TIME \ 60 Mod 60
+        CURRENT_SECONDS = CONTROL_TIME Mod 60
 
-        CONTROL_TIME = CInt(MOVIE(c).LENGTH \ 1000)
-        TOTAL_HOURS = CInt(CONTROL_TIME \ 3600)
-        TOTAL_MINUTES = CInt(CONTROL_TIME \ 60 Mod 60)
-        TOTAL_SECONDS = CInt(CONTROL_TIME Mod 60)
+        CONTROL_TIME = MOVIE(c).LENGTH \ 1000
+        TOTAL_HOURS = CONTROL_TIME \ 3600
+        TOTAL_MINUTES = CONTROL_TIME \ 60 Mod 60
+        TOTAL_SECONDS = CONTROL_TIME Mod 60
 
         ' calculate quality factor
         Dim WIDTH_HEIGHT As Integer = (MOVIE(c).SCREEN_WIDTH * MOVIE(c).SCREEN_HEIGHT)
@@ -325,12 +325,12 @@ Partial Public Class Form1
 
         ' Bitrate in kbit/s over frames per second, times 1000, gives bits per frame: 1950 at
         ' 25000 gives 78000.
-        BitsPerFrame = CType(Integer.Parse(MOVIE(c).VIDEO_BITRATE) / (MOVIE(c).FPS / 1000) * 1000, Single)
+        BitsPerFrame = Integer.Parse(MOVIE(c).VIDEO_BITRATE) / (MOVIE(c).FPS / 1000) * 1000
         ' Bits per pixel: 78000 / 414720 = 0.19 at 720x576.
         MOVIE(c).QUALITY_FACTOR = (BitsPerFrame / WIDTH_HEIGHT).ToString("0.#0").Replace(",", ".")
 
         ' calculate DISPLAY ASPECT RATIO
-        DAR = CType(MOVIE(c).SCREEN_WIDTH / MOVIE(c).SCREEN_HEIGHT, Single)
+        DAR = MOVIE(c).SCREEN_WIDTH / MOVIE(c).SCREEN_HEIGHT
 
         ' calculate PAL or NTSC
         Select Case MOVIE(c).FPS.ToString.Substring(0, 2)

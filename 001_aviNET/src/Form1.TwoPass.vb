@@ -273,7 +273,7 @@ Partial Public Class Form1
             Dim frameETA, framePERCENTAGE As Integer
             ' Same parsing as pass12Handler: frame at index 1, speed at 3, remaining milliseconds
             ' at 4.
-            x = outLine.Data.Split(CChar(" "))
+            x = outLine.Data.Split(" "c)
             'CALCULATE PERCENTAGE (DEFINE FRAME COUNT!)
             framePERCENTAGE = CInt((x(1) / MOVIE(c).FRAMES) * 100)
             If x(3).Contains(".") Then
@@ -296,7 +296,7 @@ Partial Public Class Form1
     Private Sub pass11Text(ByVal consoleTEXT As String)
         Dim x As String()
         Dim frameETA, framePERCENTAGE As Integer
-        x = consoleTEXT.Split(CChar(" "))
+        x = consoleTEXT.Split(" "c)
         'CALCULATE PERCENTAGE (DEFINE FRAME COUNT!)
         framePERCENTAGE = CInt((x(1) / MOVIE(c).FRAMES) * 100)
         If x(3).Contains(".") Then
@@ -337,7 +337,7 @@ Partial Public Class Form1
             ' The fields are counted on the untrimmed line, split at every single space, so two
             ' spaces in a row add an empty field and shift the indices. At least five fields are
             ' expected.
-            x = outLine.Data.Split(CChar(" "))
+            x = outLine.Data.Split(" "c)
             'CALCULATE PERCENTAGE (DEFINE FRAME COUNT!)
             framePERCENTAGE = CInt((x(1) / MOVIE(c).FRAMES) * 100)
             ' The speed is cut at the decimal point, so 12.7 shows as 12. A value with no point
@@ -364,7 +364,7 @@ Partial Public Class Form1
     Private Sub pass12Text(ByVal consoleTEXT As String)
         Dim x As String()
         Dim frameETA, framePERCENTAGE As Integer
-        x = consoleTEXT.Split(CChar(" "))
+        x = consoleTEXT.Split(" "c)
         'CALCULATE PERCENTAGE (DEFINE FRAME COUNT!)
         framePERCENTAGE = CInt((x(1) / MOVIE(c).FRAMES) * 100)
         If x(3).Contains(".") Then
@@ -399,7 +399,7 @@ Partial Public Class Form1
             Dim x As String()
             Dim frameETA, framePERCENTAGE As Integer
             ' Same parsing as pass12Handler, applied to pass 2 output.
-            x = outLine.Data.Split(CChar(" "))
+            x = outLine.Data.Split(" "c)
             'CALCULATE PERCENTAGE (DEFINE FRAME COUNT!)
             framePERCENTAGE = CInt((x(1) / MOVIE(c).FRAMES) * 100)
             If x(3).Contains(".") Then
@@ -422,7 +422,7 @@ Partial Public Class Form1
     Private Sub pass22Text(ByVal consoleTEXT As String)
         Dim x As String()
         Dim frameETA, framePERCENTAGE As Integer
-        x = consoleTEXT.Split(CChar(" "))
+        x = consoleTEXT.Split(" "c)
         'CALCULATE PERCENTAGE (DEFINE FRAME COUNT!)
         framePERCENTAGE = CInt((x(1) / MOVIE(c).FRAMES) * 100)
         If x(3).Contains(".") Then

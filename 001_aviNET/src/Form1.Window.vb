@@ -172,16 +172,14 @@ Partial Public Class Form1
             My.Settings.FILTER_AUTOCROP = 32
         End If
         MOVIE(c).FILTER_AUTOCROP = My.Settings.FILTER_AUTOCROP
-        Dim HQ As Boolean = My.Settings.HQ
-        If HQ = True Then
+        If My.Settings.HQ = True Then
             checkHQ.Checked = True
         Else
             checkHQ.Checked = False
         End If
         MOVIE(c).HQ = My.Settings.HQ
         ' DELETE_TEMP only sets the checkbox and is not copied into MOVIE(c).
-        Dim DELETE_TEMPS As Boolean = My.Settings.DELETE_TEMP
-        If DELETE_TEMPS = True Then
+        If My.Settings.DELETE_TEMP = True Then
             checkDELETE.Checked = True
         Else
             checkDELETE.Checked = False
