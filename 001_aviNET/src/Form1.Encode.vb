@@ -17,7 +17,7 @@ Partial Public Class Form1
 
 #End Region
 
-#Region "AUDIO_CONVERT LA/A//C/L/M/E/P/5/0"
+#Region "AUDIO_CONVERT"
 
 #Region "AUDIO_CONVERT WAV >> MP3"
 
@@ -546,7 +546,7 @@ Partial Public Class Form1
 
 #End Region
 
-#Region "VIDEO_CONVERT LA/A//C/L/M/E/P/5/0"
+#Region "VIDEO_CONVERT"
 
 #Region "VIDEO_CONVERT START/STOP/FINISH/" 
 

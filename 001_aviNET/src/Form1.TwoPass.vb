@@ -256,7 +256,7 @@ Partial Public Class Form1
 #End Region
 
 
-#Region " VIDEO ENCODE PASS 1/2 - avs2avi.exe - Outline Handler/Text "
+#Region " VIDEO ENCODE PASS 1/1 - avs2avi.exe - Outline Handler/Text "
 
     'OUTPUT ENCODING PROGRESS
     Private Sub pass11Handler(ByVal sendingProcess As Object, ByVal outLine As DataReceivedEventArgs) Handles pass11CLI.OutputDataReceived

@@ -7,7 +7,7 @@ Partial Public Class Form1
 
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
+#Region " Background Workers "
 
     'thread for indexing
     Private WithEvents INDEX As BackgroundWorker
