@@ -58,13 +58,13 @@ Module mod_MAIN
 
     Public Function SOURCE_HDD(ByVal Drive As String) As Boolean
 
-        Dim bKILL As New System.Text.RegularExpressions.Regex("^[a-z]:")
+        Dim DRIVE_PATTERN As New System.Text.RegularExpressions.Regex("^[a-z]:")
 
         ' Only paths that begin with a drive letter get this far, so UNC network paths go straight
         ' to the refusal.
-        If (bKILL.IsMatch(Drive.ToLower)) Then
+        If (DRIVE_PATTERN.IsMatch(Drive.ToLower)) Then
 
-            bKILL = Nothing
+            DRIVE_PATTERN = Nothing
             Dim THIS_DRIVE As New System.IO.DriveInfo(Drive)
 
             ' Removable, optical, network and RAM drives all fall through to the refusal.
@@ -76,7 +76,7 @@ Module mod_MAIN
 
         End If
 
-        bKILL = Nothing
+        DRIVE_PATTERN = Nothing
 
         dialog_INFO.Label1.Text = "Using CD/DVD/NETWORK files directly is not permitted..."
         dialog_INFO.Label2.Text = "Please select from one of your hard drives."
